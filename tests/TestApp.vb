@@ -53,3 +53,39 @@ Public Module TestApp
         Sql("INSERT INTO T070VerInf SELECT '" & Member & "', '" & Pc & "', hyouji_ctrl, table_name, update_ver, download_ver, before_check_date FROM T070VerInf WHERE com_member_id = '00000000'")
     End Sub
 End Module
+
+''' <summary>The center stand-in (stubs/center), started once on a free loopback port with fresh records.</summary>
+Public Module CenterStandIn
+    Private _address As String
+    Public ReadOnly Exe As String = Path.GetFullPath(Path.Combine(TestApp.AppDir, "..", "..", "stubs", "center", "bin", "center.exe"))
+
+    Public Function Address() As String
+        If _address Is Nothing Then
+            Dim received As String = Path.Combine(Path.GetDirectoryName(Exe), "data", "received")
+            If Directory.Exists(received) Then Directory.Delete(received, True)
+            Dim probe As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 0)
+            probe.Start()
+            Dim port As Integer = CType(probe.LocalEndpoint, Net.IPEndPoint).Port
+            probe.Stop()
+            Dim p As Process = Process.Start(New ProcessStartInfo("mono", """" & Exe & """ " & port) With {.UseShellExecute = False, .RedirectStandardOutput = True})
+            p.StandardOutput.ReadLine()
+            AddHandler AppDomain.CurrentDomain.DomainUnload, Sub() p.Kill()
+            _address = "http://127.0.0.1:" & port & "/"
+        End If
+        Return _address
+    End Function
+
+    ''' <summary>Runs the stand-in's offline export of a member into folder.</summary>
+    Public Sub Export(ByVal member As String, ByVal folder As String)
+        Using p As Process = Process.Start(New ProcessStartInfo("mono", """" & Exe & """ export " & member & " """ & folder & """") With {.UseShellExecute = False})
+            p.WaitForExit()
+        End Using
+    End Sub
+
+    ''' <summary>The initial password of a member: prefix and the first 8 hex of MD5 of the ID four times.</summary>
+    Public Function InitialPassword(ByVal prefix As String, ByVal member As String) As String
+        Using h = Security.Cryptography.MD5.Create()
+            Return prefix & String.Concat(h.ComputeHash(Text.Encoding.UTF8.GetBytes(member & member & member & member)).Take(4).Select(Function(b) b.ToString("x2")))
+        End Using
+    End Function
+End Module
