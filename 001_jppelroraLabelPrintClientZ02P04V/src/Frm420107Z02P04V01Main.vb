@@ -249,7 +249,7 @@ Public Class Frm420107Z02P04V01Main
         Else
             sOnlineMode = "オフライン"
             sTitleMsg = "取込処理"
-            If My.Forms.Frm420107Z02P04V01Sub.ShowDialog = System.Windows.Forms.DialogResult.Cancel Then
+            If My.Forms.MasterImportSubForm.ShowDialog = System.Windows.Forms.DialogResult.Cancel Then
                 Exit Sub
             End If
         End If
