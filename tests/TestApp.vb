@@ -89,3 +89,31 @@ Public Module CenterStandIn
         End Using
     End Function
 End Module
+
+''' <summary>
+''' Answers the program's modal dialogs so that no test waits on one: each message box is recorded
+''' in Shown and answered with OK; any other modal form is handed to OnForm.
+''' </summary>
+Public Module Dialogs
+    Public ReadOnly Shown As New List(Of String)
+    Public OnForm As Action(Of Form)
+    Private WithEvents _timer As Timer
+
+    Public Sub Start(Optional ByVal onForm As Action(Of Form) = Nothing)
+        Shown.Clear()
+        Dialogs.OnForm = onForm
+        If _timer Is Nothing Then _timer = New Timer With {.Interval = 50, .Enabled = True}
+    End Sub
+
+    Private Sub Answer(ByVal sender As Object, ByVal e As EventArgs) Handles _timer.Tick
+        For Each f As Form In Application.OpenForms.Cast(Of Form).ToArray()
+            If Not f.Modal OrElse Not f.Visible OrElse TypeOf f Is WaitingForm Then Continue For
+            If f.GetType().Name = "MessageBoxForm" Then
+                Shown.Add(f.GetType().GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(f).ToString())
+                f.DialogResult = DialogResult.OK
+            ElseIf OnForm IsNot Nothing Then
+                OnForm(f)
+            End If
+        Next
+    End Sub
+End Module
