@@ -204,7 +204,7 @@ Public Class Frm420107K01P01V01
                             WaitingForm_connectCenterInterface.ShowDialog()
 
                             ' shr_jis修正 2014/08/30
-                            SearchJisBridge.ShrJIS_EndZip()
+                            Set_shrjis_End()
 
                             CheckCenterInterface()
 
@@ -230,7 +230,7 @@ Public Class Frm420107K01P01V01
                                 WaitingForm_connectCenterInterface.ShowDialog()
 
                                 ' shr_jis修正 2014/08/30
-                                SearchJisBridge.ShrJIS_EndZip()
+                                Set_shrjis_End()
 
                                 CheckCenterInterface()
 
@@ -402,7 +402,7 @@ Public Class Frm420107K01P01V01
                         WaitingForm_connectCenterInterface.ShowDialog()
 
                         ' shr_jis修正 2014/08/30
-                        SearchJisBridge.ShrJIS_EndZip()
+                        Set_shrjis_End()
 
                         CheckCenterInterface()
 
@@ -425,7 +425,7 @@ Public Class Frm420107K01P01V01
                             WaitingForm_connectCenterInterface.ShowDialog()
 
                             ' shr_jis修正 2014/08/30
-                            SearchJisBridge.ShrJIS_EndZip()
+                            Set_shrjis_End()
 
                             CheckCenterInterface()
 
@@ -485,7 +485,7 @@ Public Class Frm420107K01P01V01
         WaitingForm_shrjis.ShowDialog()
 
         ' shr_jis修正 2014/08/30
-        SearchJisBridge.ShrJIS_EndZip()
+        Set_shrjis_End()
 
         CheckCenterInterface()
 
@@ -1096,7 +1096,7 @@ Public Class Frm420107K01P01V01
             ' With MDB, the CSV links must exist before the split downloads update the tables.
             If SystemContext.SysInfo.SQLType = SqlType.MDB Then
                 If CopyCsv(MembreCheckDt, 1) = True Then
-                    Utility.WriteTraceLog.WriteTraceLog("upMaster_org⇒upMasterフォルダコピー成功" & MasterSave.TableName.ToString(), "All")
+                    Utility.WriteTraceLog.WriteTraceLog("upMaster_org⇒upMasterフォルダコピー成功" & MasterSave?.TableName, "All")
                 End If
 
                 '-----------------
@@ -1232,7 +1232,7 @@ Public Class Frm420107K01P01V01
                 ' CopyCsv with flag 0 copies only "_<MasterCategory>.csv" for the rows of
                 ' MasterSave, and only when their count differs from the CSV files already in
                 ' upMaster.
-                If MasterSave.Rows.Count > 0 Then
+                If MasterSave IsNot Nothing AndAlso MasterSave.Rows.Count > 0 Then
                     '-----------------
                     ' リンクテーブルの作成
                     Utility.WriteTraceLog.WriteTraceLog("upMaster_org⇒upMasterコピー処理" & MasterSave.TableName.ToString(), "Start")

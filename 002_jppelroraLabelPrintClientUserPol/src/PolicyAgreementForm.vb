@@ -88,10 +88,10 @@ Public Class PolicyAgreementForm
             End If
 
             'データアクセス
-            Dim dataAc As Priralor.Connection.DataAccess
+            Dim dataAc As Byd.Connection.DataAccess
 
             '利用規約に同意したのでダウンロード日を更新
-            dataAc = Priralor.Connection.DataAccess.GetInstance()
+            dataAc = Byd.Connection.DataAccess.GetInstance()
 
             'バージョンを更新
             T070VerInf.UpdateVer(dataAc, updateDate, hyoujiCtrlArray, String.Empty, 1)
