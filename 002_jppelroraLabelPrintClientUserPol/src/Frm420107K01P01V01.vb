@@ -1191,6 +1191,7 @@ Public Class Frm420107K01P01V01
             ' the initial BeforeCheckDate, so they go through the full download. Their stored
             ' update_ver for kind "01" is kept. A category already present is not added twice.
             If Kousin1 Then
+                If MasterSave Is Nothing Then MasterSave = MembreCheckDt.Clone
                 If MasterSave.Select("MasterCategory = 'T021DeliveryDays'").Length = 0 Then
                     Dim Ver As DataRow = Entity.T070VerInf.FindByPrimaryKey(SystemContext.ComMemberID, SystemContext.ComPcID, "01", "T021DeliveryDays")
                     Dim nr11 As DataRow = MasterSave.NewRow
