@@ -35,8 +35,34 @@ Public Module TestApp
             cmd.CommandText = File.ReadAllText(Path.Combine(AppDir, "schema.sql"))
             cmd.ExecuteNonQuery()
         End Using
+        For Each marker As String In Directory.GetFiles(AppDir, "IF_*.dat")
+            File.Delete(marker)
+        Next
         SystemContext.ComMemberID = Member
         SystemContext.ComPcID = Pc
+    End Sub
+
+    ''' <summary>
+    ''' The state program A leaves for the test member (PC code registered, masters and ledger
+    ''' loaded), the client module up to date, and a login user without a group.
+    ''' </summary>
+    Public Sub SetUpMember(Optional ByVal sqlType As String = "MDB")
+        Reset(sqlType, CenterStandIn.Address())
+        CopyTemplateVersions()
+        Dim errData As New Hashtable, masters As DataTable = Nothing
+        Assert.True(New CenterInterface.PCHanbetsuCDNewReq().Request(CenterStandIn.InitialPassword("ro", Member), String.Empty, errData))
+        Dim versions As New DataTable
+        versions.Columns.Add("MasterCategory")
+        versions.Columns.Add("MasterVersion")
+        For Each r As DataRow In T070VerInf.GetMasterVer({"01", "02"}, String.Empty).Rows
+            versions.Rows.Add(r("table_name"), r("update_ver"))
+        Next
+        Dim load As New CenterInterface.MasterReq
+        Assert.True(load.Request(versions, masters, String.Empty, errData))
+        Assert.True(load.Update(Nothing, errData))
+        Sql("UPDATE T070VerInf SET update_ver = '1.0.1', download_ver = '1.0.1' WHERE hyouji_ctrl = '06'")
+        Sql("UPDATE T070VerInf SET download_ver = update_ver WHERE hyouji_ctrl = 'AC'")
+        Sql("INSERT INTO T070UsrLinMst VALUES ('" & Member & "', '" & Pc & "', 'user1', '利用者1', ' ')")
     End Sub
 
     ''' <summary>Runs SQL against the test database.</summary>
@@ -97,6 +123,7 @@ End Module
 Public Module Dialogs
     Public ReadOnly Shown As New List(Of String)
     Public OnForm As Action(Of Form)
+    Private ReadOnly _handled As New HashSet(Of Form)
     Private WithEvents _timer As Timer
 
     Public Sub Start(Optional ByVal onForm As Action(Of Form) = Nothing)
@@ -111,9 +138,23 @@ Public Module Dialogs
             If f.GetType().Name = "MessageBoxForm" Then
                 Shown.Add(f.GetType().GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(f).ToString())
                 f.DialogResult = DialogResult.OK
-            ElseIf OnForm IsNot Nothing Then
-                OnForm(f)
+            ElseIf OnForm IsNot Nothing AndAlso Not _handled.Contains(f) Then
+                _handled.Add(f)
+                Dim handle As Action(Of Form) = OnForm
+                f.BeginInvoke(Sub() handle(f))
             End If
         Next
+    End Sub
+End Module
+
+Public Module Forms
+    ''' <summary>
+    ''' Takes the FormClosing handlers off a screen whose closing ends the process, for a test whose
+    ''' flow ends that screen's modal loop (Mono closes a modal screen that is hidden).
+    ''' </summary>
+    Public Sub KeepProcessOnClose(ByVal f As Form)
+        Dim key As Object = GetType(Form).GetField("FormClosingEvent", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static).GetValue(Nothing)
+        Dim handlers = CType(GetType(ComponentModel.Component).GetProperty("Events", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(f), ComponentModel.EventHandlerList)
+        handlers.RemoveHandler(key, handlers(key))
     End Sub
 End Module
