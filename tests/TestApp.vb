@@ -80,13 +80,19 @@ Public Module TestApp
     End Sub
 End Module
 
-''' <summary>The center stand-in (stubs/center), started once on a free loopback port with fresh records.</summary>
+''' <summary>
+''' The center stand-in (stubs/center), copied beside the tests with its data and started once on a
+''' free loopback port, so its records start afresh and a center started by hand keeps its own.
+''' </summary>
 Public Module CenterStandIn
     Private _address As String
-    Public ReadOnly Exe As String = Path.GetFullPath(Path.Combine(TestApp.AppDir, "..", "..", "stubs", "center", "bin", "center.exe"))
+    Public ReadOnly Exe As String = Path.Combine(TestApp.AppDir, "center", "center.exe")
 
     Public Function Address() As String
         If _address Is Nothing Then
+            Dim built As String = Path.GetFullPath(Path.Combine(TestApp.AppDir, "..", "..", "stubs", "center", "bin"))
+            If Directory.Exists(Path.GetDirectoryName(Exe)) Then Directory.Delete(Path.GetDirectoryName(Exe), True)
+            My.Computer.FileSystem.CopyDirectory(built, Path.GetDirectoryName(Exe))
             Dim received As String = Path.Combine(Path.GetDirectoryName(Exe), "data", "received")
             If Directory.Exists(received) Then Directory.Delete(received, True)
             Dim probe As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 0)
