@@ -101,7 +101,7 @@ Friend Class Center
 
     ''' <summary>
     ''' upMaster\_マスタ名.csv（見出しなし、UTF-8）をそのマスタの表に読み込み、T070VerInf の
-    ''' update_ver と before_check_date（センターの日時）を記録する。
+    ''' update_ver と before_check_date（センターの日時）を記録する。読み込んだ CSV は消す。
     ''' </summary>
     Friend Shared Sub LoadMasters(ByVal masters As DataTable)
         If masters Is Nothing Then Return
@@ -120,6 +120,7 @@ Friend Class Center
                 ReDim Preserve values(columns - 1)
                 Entity.Db.Execute(insert, values)
             Next
+            File.Delete(MasterFile(category))
             Entity.Db.Execute("UPDATE T070VerInf SET update_ver = @3, before_check_date = @4 WHERE" & Entity.Db.Member & "AND table_name = @2",
                               SystemContext.ComMemberID, SystemContext.ComPcID, category, row("MasterVersion").ToString(),
                               If(CenterTime = String.Empty, Now.ToString("yyyyMMddHHmmss"), CenterTime))
