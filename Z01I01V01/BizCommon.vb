@@ -11,22 +11,24 @@ Namespace Biz
         ''' 起動時のバックアップ整理はファイル名の先頭 8 桁を日付として読む。
         ''' </summary>
         Public Shared Function BackUpDatabase(ByVal setting As Hashtable, ByVal kind As String) As Boolean
-            Try
-                Dim backupPath As String = setting("backup_path").ToString()
-                Directory.CreateDirectory(backupPath)
-                Dim dbFile As String = SystemContext.SysInfo.DatabaseFile
-                Dim zipName As String = Path.Combine(backupPath, Now.ToString("yyyyMMddHHmmss") & "_" & kind & ".zip")
-                Using archive As ZipArchive = ZipFile.Open(zipName, ZipArchiveMode.Create)
-                    Using source As New FileStream(dbFile, FileMode.Open, FileAccess.Read, FileShare.ReadWrite),
-                          entry As Stream = archive.CreateEntry(Path.GetFileName(dbFile)).Open()
-                        source.CopyTo(entry)
+            Return Utility.Core.Attempt(
+                Sub()
+                    Dim backupPath As String = setting("backup_path").ToString()
+                    Directory.CreateDirectory(backupPath)
+                    Using target As New FileStream(Path.Combine(backupPath, Now.ToString("yyyyMMddHHmmss") & "_" & kind & ".zip"), FileMode.CreateNew)
+                        ZipDatabase(target)
                     End Using
-                End Using
-                Return True
-            Catch ex As Exception
-                Utility.WriteErrLog.WriteErrLog(ex, False)
-                Return False
-            End Try
+                End Sub)
         End Function
+
+        ''' <summary>データベースのファイルを zip にして target に書く。</summary>
+        Friend Shared Sub ZipDatabase(ByVal target As Stream)
+            Dim dbFile As String = SystemContext.SysInfo.DatabaseFile
+            Using archive As New ZipArchive(target, ZipArchiveMode.Create, True),
+                  source As New FileStream(dbFile, FileMode.Open, FileAccess.Read, FileShare.ReadWrite),
+                  entry As Stream = archive.CreateEntry(Path.GetFileName(dbFile)).Open()
+                source.CopyTo(entry)
+            End Using
+        End Sub
     End Class
 End Namespace

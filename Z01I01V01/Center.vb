@@ -140,10 +140,18 @@ Friend Class Center
         Return count
     End Function
 
-    Friend Shared Sub SetResult(ByVal errData As Hashtable, ByVal ex As Exception)
+    ''' <summary>work を実行し、errData に結果（ReturnCD 0000 か 9999 とエラー文 ErrorInfo）を置く。</summary>
+    Friend Shared Function Attempt(ByVal errData As Hashtable, ByVal work As Action) As Boolean
+        Dim failure As Exception = Nothing
+        Try
+            work()
+        Catch ex As Exception
+            failure = ex
+            Utility.WriteErrLog.WriteErrLog(ex, False)
+        End Try
         errData.Clear()
-        errData.Add("ReturnCD", If(ex Is Nothing, OK, "9999"))
-        errData.Add("ErrorInfo", If(ex Is Nothing, String.Empty, ex.Message))
-        If ex IsNot Nothing Then Utility.WriteErrLog.WriteErrLog(ex, False)
-    End Sub
+        errData.Add("ReturnCD", If(failure Is Nothing, OK, "9999"))
+        errData.Add("ErrorInfo", If(failure Is Nothing, String.Empty, failure.Message))
+        Return failure Is Nothing
+    End Function
 End Class

@@ -22,21 +22,18 @@ Namespace CenterInterface
         ''' RequestOnly は要求ファイルをドライブの yprdata\会員番号 に書く。
         ''' </summary>
         Public Function Request(ByVal password As String, ByRef payFileName As String, ByVal errData As Hashtable) As Boolean
-            Try
-                If ExecMode = "RequestOnly" Then
-                    Directory.CreateDirectory(Center.DriveFolder())
-                    payFileName = Path.Combine(Center.DriveFolder(), "request_" & SystemContext.ComPcID & ".txt")
-                    File.WriteAllLines(payFileName, {"member=" & SystemContext.ComMemberID, "pc=" & SystemContext.ComPcID, "password=" & password})
-                Else
-                    Dim lines() As String = Center.Post("pccode", "password=" & password)
-                    SystemContext.MemberDic = New MemberDicInfo With {.pc_discrm_cd = lines(0), .env_kbn = CStr(InstallLMode)}
-                End If
-                Center.SetResult(errData, Nothing)
-                Return True
-            Catch ex As Exception
-                Center.SetResult(errData, ex)
-                Return False
-            End Try
+            Dim requestFile As String = Path.Combine(Center.DriveFolder(), "request_" & SystemContext.ComPcID & ".txt")
+            If ExecMode = "RequestOnly" Then payFileName = requestFile
+            Return Center.Attempt(errData,
+                Sub()
+                    If ExecMode = "RequestOnly" Then
+                        Directory.CreateDirectory(Center.DriveFolder())
+                        File.WriteAllLines(requestFile, {"member=" & SystemContext.ComMemberID, "pc=" & SystemContext.ComPcID, "password=" & password})
+                    Else
+                        Dim lines() As String = Center.Post("pccode", "password=" & password)
+                        SystemContext.MemberDic = New MemberDicInfo With {.pc_discrm_cd = lines(0), .env_kbn = CStr(InstallLMode)}
+                    End If
+                End Sub)
         End Function
     End Class
 
@@ -46,22 +43,18 @@ Namespace CenterInterface
 
         ''' <summary>ドライブの yprdata\会員番号 の応答ファイルをアプリケーションフォルダの usbimport にコピーする。</summary>
         Public Function Receive(ByVal dtReq As DataTable, ByVal errData As Hashtable) As Boolean
-            Try
-                Dim source As String = Center.DriveFolder()
-                If Not File.Exists(Path.Combine(source, "master.txt")) Then
-                    Throw New ApplicationException("ドライブに取込データがありません。" & source)
-                End If
-                If Directory.Exists(Center.ImportFolder()) Then Directory.Delete(Center.ImportFolder(), True)
-                Directory.CreateDirectory(Center.ImportFolder())
-                For Each fi As FileInfo In New DirectoryInfo(source).GetFiles("*.*")
-                    If Not fi.Name.StartsWith("request_") Then fi.CopyTo(Path.Combine(Center.ImportFolder(), fi.Name))
-                Next
-                Center.SetResult(errData, Nothing)
-                Return True
-            Catch ex As Exception
-                Center.SetResult(errData, ex)
-                Return False
-            End Try
+            Return Center.Attempt(errData,
+                Sub()
+                    Dim source As String = Center.DriveFolder()
+                    If Not File.Exists(Path.Combine(source, "master.txt")) Then
+                        Throw New ApplicationException("ドライブに取込データがありません。" & source)
+                    End If
+                    If Directory.Exists(Center.ImportFolder()) Then Directory.Delete(Center.ImportFolder(), True)
+                    Directory.CreateDirectory(Center.ImportFolder())
+                    For Each fi As FileInfo In New DirectoryInfo(source).GetFiles("*.*")
+                        If Not fi.Name.StartsWith("request_") Then fi.CopyTo(Path.Combine(Center.ImportFolder(), fi.Name))
+                    Next
+                End Sub)
         End Function
     End Class
 
@@ -76,36 +69,27 @@ Namespace CenterInterface
         ''' ResponseOnly は取り込んだ master.txt と CSV を使う。dtRes に受け取ったマスタとバージョン。
         ''' </summary>
         Public Function Request(ByVal dtReq As DataTable, ByRef dtRes As DataTable, ByRef payFileName As String, ByVal errData As Hashtable) As Boolean
-            Try
-                Directory.CreateDirectory(Path.Combine(Center.AppDir, "upMaster"))
-                If ExecMode = "ResponseOnly" Then
-                    payFileName = Path.Combine(Center.ImportFolder(), "master.txt")
-                    dtRes = Center.MasterTable(File.ReadAllLines(payFileName, Encoding.UTF8))
-                    For Each row As DataRow In dtRes.Rows
-                        File.Copy(Path.Combine(Center.ImportFolder(), "_" & row("MasterCategory").ToString() & ".csv"), Center.MasterFile(row("MasterCategory").ToString()), True)
-                    Next
-                Else
-                    dtRes = Biz.CenterServiceAction.Download(dtReq)
-                End If
-                _masters = dtRes
-                Center.SetResult(errData, Nothing)
-                Return True
-            Catch ex As Exception
-                Center.SetResult(errData, ex)
-                Return False
-            End Try
+            Dim listFile As String = Path.Combine(Center.ImportFolder(), "master.txt")
+            If ExecMode = "ResponseOnly" Then payFileName = listFile
+            Dim ok As Boolean = Center.Attempt(errData,
+                Sub()
+                    Directory.CreateDirectory(Path.Combine(Center.AppDir, "upMaster"))
+                    If ExecMode = "ResponseOnly" Then
+                        _masters = Center.MasterTable(File.ReadAllLines(listFile, Encoding.UTF8))
+                        For Each row As DataRow In _masters.Rows
+                            File.Copy(Path.Combine(Center.ImportFolder(), "_" & row("MasterCategory").ToString() & ".csv"), Center.MasterFile(row("MasterCategory").ToString()), True)
+                        Next
+                    Else
+                        _masters = Biz.CenterServiceAction.Download(dtReq)
+                    End If
+                End Sub)
+            dtRes = _masters
+            Return ok
         End Function
 
         ''' <summary>受け取ったマスタ（dt が Nothing なら直前の Request の分）を表に読み込む。</summary>
         Public Function Update(ByVal dt As DataTable, ByVal errData As Hashtable) As Boolean
-            Try
-                Center.LoadMasters(If(dt, _masters))
-                Center.SetResult(errData, Nothing)
-                Return True
-            Catch ex As Exception
-                Center.SetResult(errData, ex)
-                Return False
-            End Try
+            Return Center.Attempt(errData, Sub() Center.LoadMasters(If(dt, _masters)))
         End Function
     End Class
 
@@ -118,35 +102,26 @@ Namespace CenterInterface
         ''' 一つずつ読み、残りがなければ dtRes を Nothing にする。
         ''' </summary>
         Public Function KamotsuRequest(ByVal dtReq As DataTable, ByRef dtRes As DataTable, ByRef payFileName As String, ByVal errData As Hashtable) As Boolean
-            Try
-                Dim lines() As String
-                If ExecMode = "ResponseOnly" Then
-                    Dim frames() As String = Directory.GetFiles(Center.ImportFolder(), "frames_*.csv")
-                    Array.Sort(frames)
-                    If frames.Length = 0 Then
-                        dtRes = Nothing
-                        Center.SetResult(errData, Nothing)
-                        Return True
-                    End If
-                    payFileName = frames(0)
-                    lines = File.ReadAllLines(payFileName)
-                    File.Delete(payFileName)
-                Else
-                    lines = Center.Post("frames")
-                End If
-                Center.AddFrames(lines)
-                dtRes = New DataTable
-                dtRes.Columns.Add("StartNo", GetType(String))
-                dtRes.Columns.Add("EndNo", GetType(String))
-                For Each line As String In lines.Where(Function(l) l.StartsWith("F,"))
-                    dtRes.Rows.Add(line.Split(","c)(1), line.Split(","c)(2))
-                Next
-                Center.SetResult(errData, Nothing)
-                Return True
-            Catch ex As Exception
-                Center.SetResult(errData, ex)
-                Return False
-            End Try
+            Dim frameFile As String = Nothing, frame As DataTable = Nothing
+            If ExecMode = "ResponseOnly" Then
+                frameFile = Directory.GetFiles(Center.ImportFolder(), "frames_*.csv").OrderBy(Function(f) f).FirstOrDefault()
+                If frameFile IsNot Nothing Then payFileName = frameFile
+            End If
+            Dim ok As Boolean = Center.Attempt(errData,
+                Sub()
+                    If ExecMode = "ResponseOnly" AndAlso frameFile Is Nothing Then Return
+                    Dim lines() As String = If(frameFile Is Nothing, Center.Post("frames"), File.ReadAllLines(frameFile))
+                    Center.AddFrames(lines)
+                    If frameFile IsNot Nothing Then File.Delete(frameFile)
+                    frame = New DataTable
+                    frame.Columns.Add("StartNo", GetType(String))
+                    frame.Columns.Add("EndNo", GetType(String))
+                    For Each line As String In lines.Where(Function(l) l.StartsWith("F,"))
+                        frame.Rows.Add(line.Split(","c)(1), line.Split(","c)(2))
+                    Next
+                End Sub)
+            dtRes = frame
+            Return ok
         End Function
     End Class
 End Namespace

@@ -164,11 +164,7 @@ Namespace Biz
             Return Run(
                 Sub()
                     Using buffer As New MemoryStream
-                        Using archive As New ZipArchive(buffer, ZipArchiveMode.Create, True),
-                              source As New FileStream(SystemContext.SysInfo.DatabaseFile, FileMode.Open, FileAccess.Read, FileShare.ReadWrite),
-                              entry As Stream = archive.CreateEntry(Path.GetFileName(SystemContext.SysInfo.DatabaseFile)).Open()
-                            source.CopyTo(entry)
-                        End Using
+                        BizCommon.ZipDatabase(buffer)
                         Center.Post("backup", "data=" & Convert.ToBase64String(buffer.ToArray()))
                     End Using
                 End Sub)

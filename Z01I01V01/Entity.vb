@@ -237,15 +237,12 @@ Namespace Entity
 
         ''' <summary>会員のデータがローカルになければ T030MasterUpFlg を立てる。読めなければ False。</summary>
         Public Shared Function CheckMemberFarPdtDicData() As Boolean
-            Try
-                If Db.Query("SELECT 1 FROM T070MemberFarPdtDic WHERE com_member_id = @0", SystemContext.ComMemberID).Rows.Count = 0 Then
-                    T030MasterUpFlg = True
-                End If
-                Return True
-            Catch ex As Exception
-                Utility.WriteErrLog.WriteErrLog(ex, False)
-                Return False
-            End Try
+            Return Utility.Core.Attempt(
+                Sub()
+                    If Db.Query("SELECT 1 FROM T070MemberFarPdtDic WHERE com_member_id = @0", SystemContext.ComMemberID).Rows.Count = 0 Then
+                        T030MasterUpFlg = True
+                    End If
+                End Sub)
         End Function
 
         Public Shared Function GetLblPrtMemberPytMtdCod() As DataTable

@@ -22,28 +22,21 @@ Namespace Utility
         End Function
 
         Public Shared Function DeleteFile(ByVal path As String) As Boolean
-            Try
-                If System.IO.File.Exists(path) Then System.IO.File.Delete(path)
-                Return True
-            Catch ex As Exception
-                WriteErrLog.WriteErrLog(ex, False)
-                Return False
-            End Try
+            Return Attempt(Sub() If System.IO.File.Exists(path) Then System.IO.File.Delete(path))
         End Function
 
         Public Shared Function CopyFile(ByVal source As String, ByVal dest As String, Optional ByVal overwrite As Boolean = False) As Boolean
-            Try
-                System.IO.File.Copy(source, dest, overwrite)
-                Return True
-            Catch ex As Exception
-                WriteErrLog.WriteErrLog(ex, False)
-                Return False
-            End Try
+            Return Attempt(Sub() System.IO.File.Copy(source, dest, overwrite))
         End Function
 
         Public Shared Function DeleteDirectory(ByVal path As String, ByVal recursive As Boolean) As Boolean
+            Return Attempt(Sub() If Directory.Exists(path) Then Directory.Delete(path, recursive))
+        End Function
+
+        ''' <summary>work を実行する。失敗はエラーログに書いて False。</summary>
+        Friend Shared Function Attempt(ByVal work As Action) As Boolean
             Try
-                If Directory.Exists(path) Then Directory.Delete(path, recursive)
+                work()
                 Return True
             Catch ex As Exception
                 WriteErrLog.WriteErrLog(ex, False)
