@@ -127,19 +127,6 @@ Friend Class Center
         Next
     End Sub
 
-    ''' <summary>追跡番号枠（「F,開始番号,終了番号」の行）を T070Numbering に加える。加えた数を返す。</summary>
-    Friend Shared Function AddFrames(ByVal lines() As String) As Integer
-        Dim count As Integer = 0
-        For Each line As String In lines
-            Dim f() As String = line.Split(","c)
-            If f(0) <> "F" Then Continue For
-            Entity.Db.Execute("INSERT OR REPLACE INTO T070Numbering VALUES (@0, @1, '01', @2, @3, @2)",
-                              SystemContext.ComMemberID, SystemContext.ComPcID, f(1), f(2))
-            count += 1
-        Next
-        Return count
-    End Function
-
     ''' <summary>work を実行し、errData に結果（ReturnCD 0000 か 9999 とエラー文 ErrorInfo）を置く。</summary>
     Friend Shared Function Attempt(ByVal errData As Hashtable, ByVal work As Action) As Boolean
         Dim failure As Exception = Nothing

@@ -98,7 +98,7 @@ Namespace CenterInterface
         Inherits CenterRequest
 
         ''' <summary>
-        ''' 追跡番号枠を一つ受け取り T070Numbering に加える。ResponseOnly は取り込んだ frames_*.csv を
+        ''' 追跡番号枠（「F,開始番号,終了番号」の行）を一つ受け取り T070Numbering に加える。ResponseOnly は取り込んだ frames_*.csv を
         ''' 一つずつ読み、残りがなければ dtRes を Nothing にする。
         ''' </summary>
         Public Function KamotsuRequest(ByVal dtReq As DataTable, ByRef dtRes As DataTable, ByRef payFileName As String, ByVal errData As Hashtable) As Boolean
@@ -111,14 +111,15 @@ Namespace CenterInterface
                 Sub()
                     If ExecMode = "ResponseOnly" AndAlso frameFile Is Nothing Then Return
                     Dim lines() As String = If(frameFile Is Nothing, Center.Post("frames"), File.ReadAllLines(frameFile))
-                    Center.AddFrames(lines)
-                    If frameFile IsNot Nothing Then File.Delete(frameFile)
                     frame = New DataTable
                     frame.Columns.Add("StartNo", GetType(String))
                     frame.Columns.Add("EndNo", GetType(String))
-                    For Each line As String In lines.Where(Function(l) l.StartsWith("F,"))
-                        frame.Rows.Add(line.Split(","c)(1), line.Split(","c)(2))
+                    For Each f() As String In lines.Where(Function(l) l.StartsWith("F,")).Select(Function(l) l.Split(","c))
+                        Entity.Db.Execute("INSERT OR REPLACE INTO T070Numbering VALUES (@0, @1, '01', @2, @3, @2)",
+                                          SystemContext.ComMemberID, SystemContext.ComPcID, f(1), f(2))
+                        frame.Rows.Add(f(1), f(2))
                     Next
+                    If frameFile IsNot Nothing Then File.Delete(frameFile)
                 End Sub)
             dtRes = frame
             Return ok

@@ -7,15 +7,15 @@ Namespace Controls
         None = 0
     End Enum
 
-    ''' <summary>入力欄。Value は Text、フォーカス中は FocusColor、外れると BgColor。</summary>
+    ''' <summary>入力欄。Value は Text。</summary>
     Public Class EditText
         Inherits TextBox
         Implements ISupportInitialize
 
         Public Property AllowSpace As Boolean
-        Public Property BgColor As Color = Color.White
+        Public Property BgColor As Color
         Public Property CanCustomilze As Boolean
-        Public Property FocusColor As Color = Color.LightBlue
+        Public Property FocusColor As Color
         Public Property Format As String
         Public Property Group As GroupKey
         Public Property GuideText As String
@@ -34,17 +34,6 @@ Namespace Controls
 
         Public Sub SetFocus()
             Focus()
-        End Sub
-
-        Protected Overrides Sub OnEnter(ByVal e As EventArgs)
-            BackColor = FocusColor
-            If HighLightText Then SelectAll()
-            MyBase.OnEnter(e)
-        End Sub
-
-        Protected Overrides Sub OnLeave(ByVal e As EventArgs)
-            BackColor = BgColor
-            MyBase.OnLeave(e)
         End Sub
 
         Public Sub BeginInit() Implements ISupportInitialize.BeginInit
@@ -103,9 +92,9 @@ Namespace Controls
         Inherits ComboBox
         Implements ISupportInitialize
 
-        Public Property BgColor As Color = Color.White
+        Public Property BgColor As Color
         Public Property CanCustomilze As Boolean
-        Public Property FocusColor As Color = Color.LightBlue
+        Public Property FocusColor As Color
         Public Property Group As GroupKey
         Public Property GuideText As String
         Public Property IsRequired As Boolean
@@ -122,16 +111,6 @@ Namespace Controls
 
         Public Sub SetFocus()
             Focus()
-        End Sub
-
-        Protected Overrides Sub OnEnter(ByVal e As EventArgs)
-            BackColor = FocusColor
-            MyBase.OnEnter(e)
-        End Sub
-
-        Protected Overrides Sub OnLeave(ByVal e As EventArgs)
-            BackColor = BgColor
-            MyBase.OnLeave(e)
         End Sub
 
         Public Sub BeginInit() Implements ISupportInitialize.BeginInit

@@ -38,12 +38,11 @@ Public Class CenterTests
         Register()
         SystemContext.MemberDic.pc_discrm_cd = "WRONG"
         Assert.Contains("PC判別コードが一致しません", CenterServiceAction.VersionCheck(Nothing, Nothing, Nothing))
-        SystemContext.ComMemberID = "99999999"
-        Assert.Equal("会員番号が登録されていません。", CenterServiceAction.LoginInfoSend())
         Assert.Single(Directory.GetFiles(AppDir, "IF_ERROR_03_*.dat"))
+        SystemContext.ComMemberID = "99999999"
         Dim errData As New Hashtable
         Assert.False(New PCHanbetsuCDNewReq().Request(InitialPassword("ro", "99999999"), String.Empty, errData))
-        Assert.Equal("9999", errData("ReturnCD"))
+        Assert.Equal({"9999", "会員番号が登録されていません。"}, {errData("ReturnCD"), errData("ErrorInfo")})
     End Sub
 
     <Fact>
