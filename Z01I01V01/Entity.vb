@@ -137,9 +137,9 @@ Namespace Entity
 
     ''' <summary>ログイングループ。</summary>
     Public Class T070GrpLinMst
+        ''' <summary>データベースにあるすべてのグループ（画面表示時は会員・PC がまだ決まっていない）。</summary>
         Public Shared Function GetAllData() As DataTable
-            Return Db.Query("SELECT login_group_id, login_group_nm FROM T070GrpLinMst WHERE" & Db.Member & "ORDER BY login_group_id",
-                            SystemContext.ComMemberID, SystemContext.ComPcID)
+            Return Db.Query("SELECT login_group_id, login_group_nm FROM T070GrpLinMst ORDER BY login_group_id")
         End Function
 
         Public Shared Function IsGroupPassExist(ByVal groupId As String) As Boolean

@@ -47,8 +47,13 @@ Public Class ProgramBTests
     Public Sub LoginWithGroupShowsTheNewTermsThenTheStartMenu()
         SetUpMember()
         Sql("INSERT INTO T070GrpLinMst VALUES ('" & Member & "', '" & Pc & "', 'G1', '出荷', 'pw')")
+        Sql("INSERT INTO T070GrpLinMst VALUES ('" & Member & "', '" & Pc & "', 'G2', '事務', NULL)")
         Sql("UPDATE T070VerInf SET download_ver = '20261201' WHERE hyouji_ctrl = 'AC'")
+        ' Main shows the screen before the member and PC are known.
+        SystemContext.ComMemberID = String.Empty
+        SystemContext.ComPcID = String.Empty
         Dim screen = OpenScreen()
+        Assert.Equal(3, screen.cmbGroup.Items.Count)
         screen.cmbGroup.SelectedIndex = 1
         screen.txtPassword.Text = "bad"
         screen.btnLogin.PerformClick()
