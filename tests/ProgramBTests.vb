@@ -127,7 +127,7 @@ Public Class ProgramBTests
             Do Until (File.Exists(shrjis) AndAlso File.ReadAllText(shrjis).Contains("ZIP END")) OrElse Now > until
                 Threading.Thread.Sleep(500)
             Loop
-            Process.Start("pkill", "-f 420107K01P01V01.exe").WaitForExit()
+            Process.Start("pkill", "-f """ & Path.Combine(AppDir, "420107K01P01V01.exe") & """").WaitForExit()
             Assert.True(start.HasExited)
         End Using
         Dim names = Directory.GetFiles(backup).Select(Function(f) Path.GetFileName(f)).ToArray()
