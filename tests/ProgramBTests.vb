@@ -20,6 +20,9 @@ Public Class ProgramBTests
         SetUpMember()
         Sql("UPDATE T070VerInf SET update_ver = '1' WHERE table_name = 'T021DeliveryArea'")
         Sql("DELETE FROM T021DeliveryArea")
+        ' A changed payment method reloads the delivery tables in full.
+        Sql("UPDATE T070VerInf SET update_ver = '0' WHERE table_name = 'T070MemberFarPdtDic'")
+        Sql("UPDATE T070MemberFarPdtDic SET pyt_mtd_cod = '9'")
         Sql("INSERT INTO T040Shukka VALUES ('100000000001', '" & Member & "', '" & Pc & "', '山田', '1000001', '0', NULL, NULL)")
         Dim screen = OpenScreen()
         Assert.Equal(DialogResult.OK, New WaitingForm(screen).ShowDialog())
@@ -27,6 +30,7 @@ Public Class ProgramBTests
         Assert.Empty(Dialogs.Shown)
         Assert.Equal(3, Sql("SELECT * FROM T021DeliveryArea").Rows.Count)
         Assert.Equal("2", T070VerInf.FindByPrimaryKey(Member, Pc, "01", "T021DeliveryArea")("update_ver"))
+        Assert.Equal({"1", "2"}, Sql("SELECT pyt_mtd_cod FROM T070MemberFarPdtDic ORDER BY far_pdt_cd").Rows.Cast(Of DataRow).Select(Function(r) r(0).ToString()))
         Dim shipment As DataRow = Sql("SELECT send_flg, tsuiseki_status, collect_seisan FROM T040Shukka").Rows(0)
         Assert.Equal({"1", "引受", "3000"}, shipment.ItemArray.Select(Function(v) v.ToString()))
 
@@ -41,6 +45,16 @@ Public Class ProgramBTests
         screen.btnLogin.PerformClick()
         Assert.Equal(Utility.MessageManger.GetMessage("E0742019017"), Dialogs.Shown.Last())
         Assert.True(screen.Visible)
+        ' A user without a group, and no agreement row for the member: the start menu opens.
+        Sql("UPDATE T070UsrLinMst SET login_group_id = ' '")
+        Sql("DELETE FROM T070VerInf WHERE hyouji_ctrl = 'AC'")
+        Dim menu As String = Nothing
+        Dialogs.Start(Sub(f)
+                          menu = f.Controls(0).Text
+                          f.Close()
+                      End Sub)
+        screen.btnLogin.PerformClick()
+        Assert.Contains("会員番号：" & Member, menu)
     End Sub
 
     <Fact>

@@ -693,8 +693,8 @@ Public Class Frm420107K01P01V01
         ' FormClosing. The next form is modal, and this handler ends when that form returns.
         Me.Hide()
         Dim CustRow As DataRow = Entity.T070VerInf.FindByPrimaryKey(SystemContext.ComMemberID, SystemContext.ComPcID, "AC", "利用規約同意年月日")
-        Dim PrgVer As String = Utility.Core.ReplaceNullValueAsString(CustRow("update_ver").ToString(), String.Empty)
-        Dim PrgDownVer As String = Utility.Core.ReplaceNullValueAsString(CustRow("download_ver").ToString(), String.Empty)
+        Dim PrgVer As String = Utility.Core.ReplaceNullValueAsString(CustRow?("update_ver")?.ToString(), String.Empty)
+        Dim PrgDownVer As String = Utility.Core.ReplaceNullValueAsString(CustRow?("download_ver")?.ToString(), String.Empty)
         ' download_ver and update_ver are compared as text, so they compare like numbers only when
         ' they have the same length. For example, "9" > "10" is True.
         If PrgDownVer > PrgVer Then
@@ -1366,9 +1366,9 @@ Public Class Frm420107K01P01V01
             ' updateDateTime and bm310 are both fixed-width yyyyMMddHHmmss strings, so text
             ' comparison orders them like times. With bm310 at 10:00, the window runs from 09:00
             ' to 11:00 of the same day, and a value of 11:30 triggers the warning. An empty
-            ' updateDateTime also compares below the lower bound.
-            If updateDateTime > bm310.AddHours(1).ToString("yyyyMMddHHmmss") Or
-                updateDateTime < bm310.AddHours(-1).ToString("yyyyMMddHHmmss") Then
+            ' updateDateTime (no server time received) gives no warning.
+            If updateDateTime <> String.Empty AndAlso (updateDateTime > bm310.AddHours(1).ToString("yyyyMMddHHmmss") Or
+                updateDateTime < bm310.AddHours(-1).ToString("yyyyMMddHHmmss")) Then
                 Dim currine As DirectoryInfo = New DirectoryInfo(My.Application.Info.DirectoryPath)
                 Dim currdayflg As Boolean = False
                 ' At most one warning is shown per day. A marker file WARNNING_yyyyMMdd for today
@@ -1382,7 +1382,7 @@ Public Class Frm420107K01P01V01
                 Next
                 If currdayflg = False Then
                     MessageBox.Show(MessageManger.GetMessage("E0742019028"), "エラー", MessageBoxButtons.OK)
-                    System.IO.File.Create(Path.Combine(My.Application.Info.DirectoryPath, "WARNNING_" + bm310.ToString("yyyyMMdd")))
+                    System.IO.File.Create(Path.Combine(My.Application.Info.DirectoryPath, "WARNNING_" + bm310.ToString("yyyyMMdd"))).Close()
                 End If
             End If
         End Try
