@@ -105,7 +105,9 @@ Public Class PolicyAgreementForm
             frm.ShowDialog()
 
         Catch ex As Exception
-            WriteErrLog.WriteErrLog(ex, False)
+            ' The error is shown and this screen comes back, so that it can be tried again or closed.
+            WriteErrLog.WriteErrLog(ex, True)
+            Me.Show()
         End Try
 
     End Sub
