@@ -190,8 +190,11 @@ Public Class Svc420107K01P01V01
             For Each fol As System.IO.DirectoryInfo In diFrom.GetDirectories("*")
                 Dim zipname As New C1.C1Zip.C1ZipFile()
                 zipname.Create(fol.FullName & ".zip")
-                zipname.Entries.AddFolder(fol.FullName, "*.*", True)
-                zipname.Close()
+                Try
+                    zipname.Entries.AddFolder(fol.FullName, "*.*", True)
+                Finally
+                    zipname.Close()
+                End Try
                 If System.IO.File.Exists(System.IO.Path.Combine(zDrvFolder, fol.Name & ".zip")) Then
                     If Not Utility.Core.DeleteFile(System.IO.Path.Combine(zDrvFolder, fol.Name & ".zip")) Then
                         Throw New System.Exception("ファイル削除失敗:" & System.IO.Path.Combine(zDrvFolder, fol.Name & ".zip"))
@@ -252,8 +255,11 @@ Public Class Svc420107K01P01V01
 
                     Dim objZip As New C1.C1Zip.C1ZipFile
                     objZip.Open(System.IO.Path.Combine(diTo.FullName, flZ.Name))
-                    objZip.Entries.ExtractFolder(diTo.FullName)
-                    objZip.Close()
+                    Try
+                        objZip.Entries.ExtractFolder(diTo.FullName)
+                    Finally
+                        objZip.Close()
+                    End Try
 
                     For Each fiNewExe In diTo.GetFiles("420107K01P01V02.exe")
                         '新バージョンのCPUが32bitの場合、x64フォルダ以外
