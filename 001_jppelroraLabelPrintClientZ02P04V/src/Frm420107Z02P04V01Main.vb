@@ -512,6 +512,7 @@ Public Class Frm420107Z02P04V01Main
                 sbDelete01.Append(" WHERE com_member_id = " & Utility.SqlHelper.GetSqlCharForString(Configuration.SystemContext.ComMemberID))
                 sbDelete01.Append(" AND   com_pc_id     = " & Utility.SqlHelper.GetSqlCharForString(Configuration.SystemContext.ComPcID))
 
+                pq.Dispose()
                 pq = DataAccess.GetInstance.CreatePreparedQuery(sbDelete01.ToString())
                 pq.ExecuteNoQuery()
 
@@ -547,12 +548,14 @@ Public Class Frm420107Z02P04V01Main
                 sbInsert.Append(" FROM " & Table)
                 sbInsert.Append(" WHERE com_member_id = '00000000'")
                 sbInsert.Append(" AND   com_pc_id     = '0000'")
+                pq.Dispose()
                 pq = DataAccess.GetInstance.CreatePreparedQuery(sbInsert.ToString())
                 pq.ExecuteNoQuery()
 
                 sbDelete02.Append(" DELETE FROM " & Table)
                 sbDelete02.Append(" WHERE com_member_id = '00000000'")
                 sbDelete02.Append(" AND   com_pc_id     = '0000'")
+                pq.Dispose()
                 pq = DataAccess.GetInstance.CreatePreparedQuery(sbDelete02.ToString())
                 pq.ExecuteNoQuery()
             End If
