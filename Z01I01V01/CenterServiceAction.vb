@@ -18,11 +18,11 @@ Namespace Biz
         End Function
 
         ''' <summary>
-        ''' 手元のマスタ・プログラム・利用規約のバージョンを送る。センターの方が新しいマスタを MembreCheckDt、
+        ''' 手元のマスタ・プログラム・利用規約のバージョンを送る。センターの方が新しいマスタを MemberCheckDt、
         ''' 新しいクライアントモジュールを DownloadDt（どちらもなければ Nothing）、センターの日時を updateDateTime に。
         ''' 新しい利用規約は AC 行の download_ver に記録する。
         ''' </summary>
-        Public Shared Function VersionCheck(ByRef MembreCheckDt As DataTable, ByRef DownloadDt As DataTable, ByRef updateDateTime As String) As String
+        Public Shared Function VersionCheck(ByRef MemberCheckDt As DataTable, ByRef DownloadDt As DataTable, ByRef updateDateTime As String) As String
             Dim masters As DataTable = Nothing, download As DataTable = Nothing
             Dim result As String = Run(
                 Sub()
@@ -40,7 +40,7 @@ Namespace Biz
                     Next
                 End Sub)
             updateDateTime = Center.CenterTime
-            MembreCheckDt = If(masters Is Nothing OrElse masters.Rows.Count = 0, Nothing, masters)
+            MemberCheckDt = If(masters Is Nothing OrElse masters.Rows.Count = 0, Nothing, masters)
             DownloadDt = download
             Return result
         End Function

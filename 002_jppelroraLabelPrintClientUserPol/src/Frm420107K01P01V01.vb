@@ -52,8 +52,8 @@ Public Class Frm420107K01P01V01
 
         System.Windows.Forms.Application.EnableVisualStyles()
 
-        Dim x = New Frm420107K01P01V01()
-        System.Windows.Forms.Application.Run(x)
+        Dim myForm = New Frm420107K01P01V01()
+        System.Windows.Forms.Application.Run(myForm)
 
     End Sub
 
@@ -287,13 +287,13 @@ Public Class Frm420107K01P01V01
             End If
         Else
             '確認ダイアログ
-            Dim resuleDt As DataTable = Entity.T070UsrLinMst.GetUserLinMstData
-            If resuleDt.Rows.Count = 0 Then
+            Dim resultMemberDt As DataTable = Entity.T070UsrLinMst.GetUserLinMstData
+            If resultMemberDt.Rows.Count = 0 Then
                 MessageBox.Show(MessageManger.GetMessage("E0742019014"), "エラー", MessageBoxButtons.OK, MessageBoxIcon.Error)
                 Exit Sub
             Else
-                SystemContext.ComMemberID = Core.ReplaceNullValueAsString(resuleDt.Rows(0)("com_member_id"), String.Empty)
-                SystemContext.ComPcID = Core.ReplaceNullValueAsString(resuleDt.Rows(0)("com_pc_id"), String.Empty)
+                SystemContext.ComMemberID = Core.ReplaceNullValueAsString(resultMemberDt.Rows(0)("com_member_id"), String.Empty)
+                SystemContext.ComPcID = Core.ReplaceNullValueAsString(resultMemberDt.Rows(0)("com_pc_id"), String.Empty)
 
                 ' The backup settings are read and the startup backup taken before any version
                 ' copy or sync, so the backup holds the database as it was before this run changed
@@ -542,7 +542,7 @@ Public Class Frm420107K01P01V01
     ''' Runs the work for the WaitingForm switches "BackUpDatabase" and "shrjis". It always returns
     ''' True, and the shrjis return code is not used.
     ''' </summary>
-    Public Overrides Function ProcessWithWaitingForm(argWtingForm As Z01I01V01.WaitingForm, switch As String) As Boolean
+    Public Overrides Function ProcessWithWaitingForm(argWaitingForm As Z01I01V01.WaitingForm, switch As String) As Boolean
         If switch.Equals("BackUpDatabase") Then
             Dim hashTable As New Hashtable
             hashTable.Add("backup_path", backupPath)
@@ -583,12 +583,12 @@ Public Class Frm420107K01P01V01
             ' pushed to the server before the local copy is made.
             If SystemContext.SysInfo.SQLType = SqlType.SQL_SERVER Then
                 Dim EndYesNo As String = String.Empty
-                Dim l422 As Z01I01V01.Entity.T070XclCtl.LockStatus = service.CheckLockFile(EndYesNo)
-                If l422 = Z01I01V01.Entity.T070XclCtl.LockStatus.Other Then
+                Dim lckRet As Z01I01V01.Entity.T070XclCtl.LockStatus = service.CheckLockFile(EndYesNo)
+                If lckRet = Z01I01V01.Entity.T070XclCtl.LockStatus.Other Then
                     MessageBox.Show(MessageManger.GetMessage("E0742019056", EndYesNo), "エラー", MessageBoxButtons.OK, MessageBoxIcon.Error)
                     Me.Close()
                     Return False
-                ElseIf l422 = Z01I01V01.Entity.T070XclCtl.LockStatus.Success Then
+                ElseIf lckRet = Z01I01V01.Entity.T070XclCtl.LockStatus.Success Then
                     service.CreateLockFile()
                 End If
                 '最新バージョンをzDrvコピー
@@ -698,14 +698,14 @@ Public Class Frm420107K01P01V01
         ' download_ver and update_ver are compared as text, so they compare like numbers only when
         ' they have the same length. For example, "9" > "10" is True.
         If PrgDownVer > PrgVer Then
-            Dim WaitingForm_connectCenterInterface As New PolicyAgreementForm()
-            WaitingForm_connectCenterInterface.ShowDialog()
+            Dim policyForm As New PolicyAgreementForm()
+            policyForm.ShowDialog()
         ElseIf PrgDownVer <= PrgVer Then
-            Dim WaitingForm_connectCenterInterface As New Frm420107K01P02V01()
-            WaitingForm_connectCenterInterface.ShowDialog()
+            Dim startMenu As New Frm420107K01P02V01()
+            startMenu.ShowDialog()
         Else
-            Dim WaitingForm_connectCenterInterface As New Frm420107K01P02V01()
-            WaitingForm_connectCenterInterface.ShowDialog()
+            Dim startMenu As New Frm420107K01P02V01()
+            startMenu.ShowDialog()
         End If
 
 
@@ -724,7 +724,7 @@ Public Class Frm420107K01P01V01
         Dim updateDateTime As String = String.Empty
         ' Time captured before any center call. The Finally block compares it with the server time
         ' that VersionCheck returns in updateDateTime.
-        Dim bm310 As Date = Utility.SqlHelper.GetNowDateTime()
+        Dim pcDateTime As Date = Utility.SqlHelper.GetNowDateTime()
 
         Try
 
@@ -780,10 +780,10 @@ Public Class Frm420107K01P01V01
             da.BeginTransaction()
             argWaitingForm.SetMessage("バージョンチェック処理中．．．")
 
-            Dim MembreCheckDt As DataTable = Nothing
+            Dim MemberCheckDt As DataTable = Nothing
 
             Dim DownloadDt As DataTable = Nothing
-            errMsg = CenterServiceAction.VersionCheck(MembreCheckDt, DownloadDt, updateDateTime)
+            errMsg = CenterServiceAction.VersionCheck(MemberCheckDt, DownloadDt, updateDateTime)
             ' A PC code mismatch ends the process right after the rollback.
             If errMsg.Contains("PC判別コードが一致しません") Then
                 MessageBox.Show(MessageManger.GetMessage("E0742019047") + "(PC判別コード)", "エラー", MessageBoxButtons.OK, MessageBoxIcon.Error)
@@ -953,10 +953,10 @@ Public Class Frm420107K01P01V01
                         End If
                     Else
                         ' On MDB, only the updater executable beside the application is replaced.
-                        Dim cpy2xcl As String = System.IO.Path.Combine(My.Application.Info.DirectoryPath, "420107K01P01V02.exe")
-                        Dim tx As New System.IO.FileInfo(cpy2xcl)
+                        Dim updaterPath As String = System.IO.Path.Combine(My.Application.Info.DirectoryPath, "420107K01P01V02.exe")
+                        Dim updaterFile As New System.IO.FileInfo(updaterPath)
                         Dim chverapp As New DirectoryInfo(IO.Path.Combine(My.Application.Info.DirectoryPath, "verapp"))
-                        Dim lastwrite As DateTime = tx.LastWriteTime
+                        Dim lastwrite As DateTime = updaterFile.LastWriteTime
                         ' The whole verapp tree is searched. In x64 mode only paths containing
                         ' "\x64\" count, and in any other mode those paths are excluded.
                         For Each xf As System.IO.FileInfo In chverapp.GetFiles("420107K01P01V02.exe", SearchOption.AllDirectories)
@@ -982,8 +982,8 @@ Public Class Frm420107K01P01V01
                             ' one that stays. The read-only flag is cleared because CopyTo with
                             ' overwrite fails on a read-only target.
                             If xf.LastWriteTime > lastwrite Then
-                                tx.IsReadOnly = False
-                                xf.CopyTo(tx.FullName, True)
+                                updaterFile.IsReadOnly = False
+                                xf.CopyTo(updaterFile.FullName, True)
                                 lastwrite = xf.LastWriteTime
                             End If
                         Next
@@ -1036,39 +1036,39 @@ Public Class Frm420107K01P01V01
 
             ReDim Preserve rtnMasterSaves(LogicalCnt)
 
-            If MembreCheckDt IsNot Nothing Then
+            If MemberCheckDt IsNot Nothing Then
 
-                MasterSave = MembreCheckDt.Clone
+                MasterSave = MemberCheckDt.Clone
 
                 For i = 0 To rtnMasterSaves.Length - 1
-                    rtnMasterSaves(i) = MembreCheckDt.Clone
+                    rtnMasterSaves(i) = MemberCheckDt.Clone
                 Next
 
-                For i = 0 To MembreCheckDt.Rows.Count - 1
+                For i = 0 To MemberCheckDt.Rows.Count - 1
 
                     ' Rows still carrying the initial BeforeCheckDate go to MasterSave, the single
                     ' full download done later. Every other row goes into the split slot of its
                     ' category.
-                    If DBHelper.GetString(MembreCheckDt.Rows(i)("BeforeCheckDate")).Equals("19700101090000") Then
+                    If DBHelper.GetString(MemberCheckDt.Rows(i)("BeforeCheckDate")).Equals("19700101090000") Then
                         'マスタバージョンチェック用のカラム－１－にて前回データの更新日＝初期値の場合、DL対象外とする
                         Dim nr As DataRow = MasterSave.NewRow
-                        nr("MasterCategory") = MembreCheckDt.Rows(i)("MasterCategory")
-                        nr("MasterVersion") = MembreCheckDt.Rows(i)("MasterVersion")
-                        nr("BeforeCheckDate") = MembreCheckDt.Rows(i)("BeforeCheckDate")
+                        nr("MasterCategory") = MemberCheckDt.Rows(i)("MasterCategory")
+                        nr("MasterVersion") = MemberCheckDt.Rows(i)("MasterVersion")
+                        nr("BeforeCheckDate") = MemberCheckDt.Rows(i)("BeforeCheckDate")
                         MasterSave.Rows.Add(nr)
                     Else
                         ' A category with no row in code list "72" falls into slot 0.
                         Dim idx As Integer = 0
                         If Not MasterCategories Is Nothing Then
-                            Dim rows() As DataRow = MasterCategories.Select("CODE_NO = '" & DBHelper.GetString(MembreCheckDt.Rows(i)("MasterCategory")).Trim() & "'")
+                            Dim rows() As DataRow = MasterCategories.Select("CODE_NO = '" & DBHelper.GetString(MemberCheckDt.Rows(i)("MasterCategory")).Trim() & "'")
                             If rows.Length > 0 Then
                                 idx = Integer.Parse(Utility.Core.ReplaceNullValueAsString(rows(0)("CONSTANT01"), "0")) 'テーブル分割数
                             End If
                         End If
                         Dim nr2 As DataRow = rtnMasterSaves(idx).NewRow
-                        nr2("MasterCategory") = MembreCheckDt.Rows(i)("MasterCategory")
-                        nr2("MasterVersion") = MembreCheckDt.Rows(i)("MasterVersion")
-                        nr2("BeforeCheckDate") = MembreCheckDt.Rows(i)("BeforeCheckDate")
+                        nr2("MasterCategory") = MemberCheckDt.Rows(i)("MasterCategory")
+                        nr2("MasterVersion") = MemberCheckDt.Rows(i)("MasterVersion")
+                        nr2("BeforeCheckDate") = MemberCheckDt.Rows(i)("BeforeCheckDate")
                         rtnMasterSaves(idx).Rows.Add(nr2)
                     End If
                 Next
@@ -1080,7 +1080,7 @@ Public Class Frm420107K01P01V01
                     rtnMasterSaves(i).AcceptChanges()
                     ' Empty slots become Nothing, and MasterDownload and TableUpdate then receive
                     ' Nothing for them. Any Nothing slot also sets T030MasterUpFlg at 1322. When
-                    ' MembreCheckDt is Nothing, every slot stays Nothing.
+                    ' MemberCheckDt is Nothing, every slot stays Nothing.
                     If rtnMasterSaves(i).Rows.Count = 0 Then
                         rtnMasterSaves(i) = Nothing
                     End If
@@ -1095,7 +1095,7 @@ Public Class Frm420107K01P01V01
 
             ' With MDB, the CSV links must exist before the split downloads update the tables.
             If SystemContext.SysInfo.SQLType = SqlType.MDB Then
-                If CopyCsv(MembreCheckDt, 1) = True Then
+                If CopyCsv(MemberCheckDt, 1) = True Then
                     Utility.WriteTraceLog.WriteTraceLog("upMaster_org⇒upMasterフォルダコピー成功" & MasterSave?.TableName, "All")
                 End If
 
@@ -1191,7 +1191,7 @@ Public Class Frm420107K01P01V01
             ' the initial BeforeCheckDate, so they go through the full download. Their stored
             ' update_ver for kind "01" is kept. A category already present is not added twice.
             If Kousin1 Then
-                If MasterSave Is Nothing Then MasterSave = MembreCheckDt.Clone
+                If MasterSave Is Nothing Then MasterSave = MemberCheckDt.Clone
                 If MasterSave.Select("MasterCategory = 'T021DeliveryDays'").Length = 0 Then
                     Dim Ver As DataRow = Entity.T070VerInf.FindByPrimaryKey(SystemContext.ComMemberID, SystemContext.ComPcID, "01", "T021DeliveryDays")
                     Dim nr11 As DataRow = MasterSave.NewRow
@@ -1302,11 +1302,11 @@ Public Class Frm420107K01P01V01
             'バージョンチェック
             da.BeginTransaction()
             argWaitingForm.SetMessage("バージョンチェック処理中．．．")
-            Dim MembreCheckDt2 As DataTable = Nothing
+            Dim MemberCheckDt2 As DataTable = Nothing
             Dim DownloadDt2 As DataTable = Nothing
 
             ' Same handling as the first version check. Its result tables are not used.
-            errMsg = CenterServiceAction.VersionCheck(MembreCheckDt2, DownloadDt2, updateDateTime)
+            errMsg = CenterServiceAction.VersionCheck(MemberCheckDt2, DownloadDt2, updateDateTime)
             If errMsg.Contains("PC判別コードが一致しません") Then
                 MessageBox.Show(MessageManger.GetMessage("E0742019047") + "(PC判別コード)", "エラー", MessageBoxButtons.OK, MessageBoxIcon.Error)
                 da.Rollback()
@@ -1363,18 +1363,18 @@ Public Class Frm420107K01P01V01
             ProcessWithWaitingForm = False
             'ここでThrowしない
         Finally
-            ' updateDateTime and bm310 are both fixed-width yyyyMMddHHmmss strings, so text
-            ' comparison orders them like times. With bm310 at 10:00, the window runs from 09:00
-            ' to 11:00 of the same day, and a value of 11:30 triggers the warning. An empty
+            ' updateDateTime and pcDateTime are both compared as fixed-width yyyyMMddHHmmss strings,
+            ' so text comparison orders them like times. With pcDateTime at 10:00, the window runs
+            ' from 09:00 to 11:00 of the same day, and a value of 11:30 triggers the warning. An empty
             ' updateDateTime (no server time received) gives no warning.
-            If updateDateTime <> String.Empty AndAlso (updateDateTime > bm310.AddHours(1).ToString("yyyyMMddHHmmss") Or
-                updateDateTime < bm310.AddHours(-1).ToString("yyyyMMddHHmmss")) Then
-                Dim currine As DirectoryInfo = New DirectoryInfo(My.Application.Info.DirectoryPath)
+            If updateDateTime <> String.Empty AndAlso (updateDateTime > pcDateTime.AddHours(1).ToString("yyyyMMddHHmmss") Or
+                updateDateTime < pcDateTime.AddHours(-1).ToString("yyyyMMddHHmmss")) Then
+                Dim appDir As DirectoryInfo = New DirectoryInfo(My.Application.Info.DirectoryPath)
                 Dim currdayflg As Boolean = False
                 ' At most one warning is shown per day. A marker file WARNNING_yyyyMMdd for today
                 ' suppresses it, and markers for other days are deleted.
-                For Each cur As FileInfo In currine.GetFiles("WARNNING_*")
-                    If cur.Name = "WARNNING_" + bm310.ToString("yyyyMMdd") Then
+                For Each cur As FileInfo In appDir.GetFiles("WARNNING_*")
+                    If cur.Name = "WARNNING_" + pcDateTime.ToString("yyyyMMdd") Then
                         currdayflg = True
                     Else
                         Utility.Core.DeleteFile(cur)
@@ -1382,7 +1382,7 @@ Public Class Frm420107K01P01V01
                 Next
                 If currdayflg = False Then
                     MessageBox.Show(MessageManger.GetMessage("E0742019028"), "エラー", MessageBoxButtons.OK)
-                    System.IO.File.Create(Path.Combine(My.Application.Info.DirectoryPath, "WARNNING_" + bm310.ToString("yyyyMMdd"))).Close()
+                    System.IO.File.Create(Path.Combine(My.Application.Info.DirectoryPath, "WARNNING_" + pcDateTime.ToString("yyyyMMdd"))).Close()
                 End If
             End If
         End Try
@@ -1437,7 +1437,7 @@ Public Class Frm420107K01P01V01
         Dim lpInputData4 As String
         Dim lpInputData5 As String
         Dim lpOutputData1 As String
-        Dim lpOutpuData2 As String
+        Dim lpOutputData2 As String
         Dim lpOutputData3 As String
         Dim Dummy As String
 
@@ -1454,7 +1454,7 @@ Public Class Frm420107K01P01V01
         lpInputData4 = String.Empty
         lpInputData5 = String.Empty
         lpOutputData1 = String.Empty
-        lpOutpuData2 = String.Empty
+        lpOutputData2 = String.Empty
         lpOutputData3 = String.Empty
         Dummy = String.Empty
 
@@ -1462,9 +1462,9 @@ Public Class Frm420107K01P01V01
             Dim file As String = "ZIPAREA.csv"
             If System.IO.File.Exists(System.IO.Path.Combine(SystemContext.SysInfo.ApplicationDrive, file)) Then
                 If System.IO.File.Exists(System.IO.Path.Combine(My.Application.Info.DirectoryPath, file)) Then
-                    Dim fii As IO.FileInfo = New IO.FileInfo(System.IO.Path.Combine(My.Application.Info.DirectoryPath, file))
-                    Dim fi As IO.FileInfo = New IO.FileInfo(System.IO.Path.Combine(SystemContext.SysInfo.ApplicationDrive, file))
-                    If fii.LastWriteTime < fi.LastWriteTime Then
+                    Dim localFile As IO.FileInfo = New IO.FileInfo(System.IO.Path.Combine(My.Application.Info.DirectoryPath, file))
+                    Dim driveFile As IO.FileInfo = New IO.FileInfo(System.IO.Path.Combine(SystemContext.SysInfo.ApplicationDrive, file))
+                    If localFile.LastWriteTime < driveFile.LastWriteTime Then
                         Core.DeleteFile(System.IO.Path.Combine(My.Application.Info.DirectoryPath, file))
                         Core.CopyFile(System.IO.Path.Combine(SystemContext.SysInfo.ApplicationDrive, file), System.IO.Path.Combine(My.Application.Info.DirectoryPath, file))
                     End If
@@ -1484,17 +1484,17 @@ Public Class Frm420107K01P01V01
 
         lpGyoSu = "0"
 
-        lret = SHRJIS_DLL.SUB_SHRJIS.SUB_SHRJIS_SHR(lpInputDataFolder, lpFunction, lpShuryo, lpFromToDir, lpGyoSu, lpInputData1, lpInputData2, lpInputData3, lpInputData4, lpInputData5, lpOutputData1, lpOutpuData2, lpOutputData3)
+        lret = SHRJIS_DLL.SUB_SHRJIS.SUB_SHRJIS_SHR(lpInputDataFolder, lpFunction, lpShuryo, lpFromToDir, lpGyoSu, lpInputData1, lpInputData2, lpInputData3, lpInputData4, lpInputData5, lpOutputData1, lpOutputData2, lpOutputData3)
         lpShuryo = "FIN"
-        lret = SHRJIS_DLL.SUB_SHRJIS.SUB_SHRJIS_SHR(lpInputDataFolder, lpFunction, lpShuryo, lpFromToDir, lpGyoSu, lpInputData1, lpInputData2, lpInputData3, lpInputData4, lpInputData5, lpOutputData1, lpOutpuData2, lpOutputData3)
+        lret = SHRJIS_DLL.SUB_SHRJIS.SUB_SHRJIS_SHR(lpInputDataFolder, lpFunction, lpShuryo, lpFromToDir, lpGyoSu, lpInputData1, lpInputData2, lpInputData3, lpInputData4, lpInputData5, lpOutputData1, lpOutputData2, lpOutputData3)
         lpFunction = "ZIP"
         lpShuryo = "INIT"
 
         lpGyoSu = "0"
 
-        lret = SHRJIS_DLL.SUB_SHRJIS.SUB_SHRJIS_SHR(lpInputDataFolder, lpFunction, lpShuryo, lpFromToDir, lpGyoSu, lpInputData1, lpInputData2, lpInputData3, lpInputData4, lpInputData5, lpOutputData1, lpOutpuData2, lpOutputData3)
+        lret = SHRJIS_DLL.SUB_SHRJIS.SUB_SHRJIS_SHR(lpInputDataFolder, lpFunction, lpShuryo, lpFromToDir, lpGyoSu, lpInputData1, lpInputData2, lpInputData3, lpInputData4, lpInputData5, lpOutputData1, lpOutputData2, lpOutputData3)
         lpShuryo = "FIN"
-        lret = SHRJIS_DLL.SUB_SHRJIS.SUB_SHRJIS_SHR(lpInputDataFolder, lpFunction, lpShuryo, lpFromToDir, lpGyoSu, lpInputData1, lpInputData2, lpInputData3, lpInputData4, lpInputData5, lpOutputData1, lpOutpuData2, lpOutputData3)
+        lret = SHRJIS_DLL.SUB_SHRJIS.SUB_SHRJIS_SHR(lpInputDataFolder, lpFunction, lpShuryo, lpFromToDir, lpGyoSu, lpInputData1, lpInputData2, lpInputData3, lpInputData4, lpInputData5, lpOutputData1, lpOutputData2, lpOutputData3)
         Return lret
 
     End Function
@@ -1513,7 +1513,7 @@ Public Class Frm420107K01P01V01
         Dim lpInputData4 As String
         Dim lpInputData5 As String
         Dim lpOutputData1 As String
-        Dim lpOutpuData2 As String
+        Dim lpOutputData2 As String
         Dim lpOutputData3 As String
         Dim Dummy As String
 
@@ -1529,7 +1529,7 @@ Public Class Frm420107K01P01V01
         lpInputData4 = String.Empty
         lpInputData5 = String.Empty
         lpOutputData1 = String.Empty
-        lpOutpuData2 = String.Empty
+        lpOutputData2 = String.Empty
         lpOutputData3 = String.Empty
         Dummy = String.Empty
 
@@ -1537,7 +1537,7 @@ Public Class Frm420107K01P01V01
         lpShuryo = "END"
         lpGyoSu = "0"
 
-        lret = SHRJIS_DLL.SUB_SHRJIS.SUB_SHRJIS_SHR(lpInputDataFolder, lpFunction, lpShuryo, lpFromToDir, lpGyoSu, lpInputData1, lpInputData2, lpInputData3, lpInputData4, lpInputData5, lpOutputData1, lpOutpuData2, lpOutputData3)
+        lret = SHRJIS_DLL.SUB_SHRJIS.SUB_SHRJIS_SHR(lpInputDataFolder, lpFunction, lpShuryo, lpFromToDir, lpGyoSu, lpInputData1, lpInputData2, lpInputData3, lpInputData4, lpInputData5, lpOutputData1, lpOutputData2, lpOutputData3)
 
     End Sub
 
@@ -1598,7 +1598,7 @@ Public Class Frm420107K01P01V01
             Next
 
             fileNameFormat = "IF_TIMEOUT_"
-            Dim chekDate As String
+            Dim checkDate As String
             Dim resCntStr As String
             Dim fis As IO.FileInfo
             For Each fis In dir.GetFiles(fileNameFormat & "*.dat")
@@ -1611,9 +1611,9 @@ Public Class Frm420107K01P01V01
                 If resCntStr IsNot Nothing AndAlso Not resCntStr.Trim().ToUpper() = "TIMEOUT" Then
                     Exit For
                 End If
-                chekDate = fis.Name.Split(".")(0).Replace(fileNameFormat, String.Empty)
+                checkDate = fis.Name.Split(".")(0).Replace(fileNameFormat, String.Empty)
 
-                If chekDate <= targetStr Then
+                If checkDate <= targetStr Then
                     resCntStr = String.Empty
                     resCntStr = MessageManger.GetMessage("E0742019072")
 
@@ -1796,30 +1796,29 @@ Public Class Frm420107K01P01V01
 #Region "リンクテーブル作成"
 
     ''' <summary>
-    ''' fromFile is the target (upMaster) and toFile the source (upMaster_org). Flag 1 copies the
-    ''' whole folder, and argMasterReqSendData is then not read. Any other flag copies per
-    ''' MasterCategory.
+    ''' upMaster_org is copied into upMaster. Flag 1 copies the whole folder, and
+    ''' argMasterReqSendData is then not read. Any other flag copies per MasterCategory.
     ''' </summary>
     Private Function CopyCsv(argMasterReqSendData As DataTable, ByVal argAllFlg As Integer) As Boolean
         '------------------------
         '顧客用のmdbにtext をコピー
-        Dim fromFile As String = IO.Path.Combine(My.Application.Info.DirectoryPath, "upMaster")
-        Dim toFile As String = IO.Path.Combine(My.Application.Info.DirectoryPath, "upMaster_org")
+        Dim upMasterDir As String = IO.Path.Combine(My.Application.Info.DirectoryPath, "upMaster")
+        Dim upMasterOrgDir As String = IO.Path.Combine(My.Application.Info.DirectoryPath, "upMaster_org")
 
 
         Try
             If argAllFlg = 1 Then
-                My.Computer.FileSystem.CopyDirectory(toFile, fromFile)
+                My.Computer.FileSystem.CopyDirectory(upMasterOrgDir, upMasterDir)
             Else
-                Dim fromfiles = My.Computer.FileSystem.GetFiles(
-                fromFile,
+                Dim upMasterFiles = My.Computer.FileSystem.GetFiles(
+                upMasterDir,
                 Microsoft.VisualBasic.FileIO.SearchOption.SearchTopLevelOnly,
                 "_*.csv")
-                If argMasterReqSendData.Rows.Count <> fromfiles.Count Then
+                If argMasterReqSendData.Rows.Count <> upMasterFiles.Count Then
                     Dim copyfile As String
                     For index As Integer = 0 To argMasterReqSendData.Rows.Count - 1
                         copyfile = "_" & argMasterReqSendData.Rows(index)("MasterCategory").ToString & ".csv"
-                        Core.CopyFile(IO.Path.Combine(toFile, copyfile), IO.Path.Combine(fromFile, copyfile))
+                        Core.CopyFile(IO.Path.Combine(upMasterOrgDir, copyfile), IO.Path.Combine(upMasterDir, copyfile))
                     Next
                 End If
             End If
