@@ -150,8 +150,8 @@ Public Class Frm420107K01P01V01
 
         ' The first command-line argument is a comma-separated list and must have exactly 10
         ' fields. Field 0 is the member ID, 1 the PC ID, 7 a version to record, 8 the result code
-        ' and 9 the error text. Any other count skips this whole block and goes to the common tail
-        ' at 665.
+        ' and 9 the error text. Any other count skips this whole block and goes to the common
+        ' tail.
         Dim args As String() = Nothing
         'コマンドでパラメータ設定
         If Environment.GetCommandLineArgs().Length > 1 Then
@@ -213,7 +213,7 @@ Public Class Frm420107K01P01V01
                     Else
                         ' A member with no current row is looked up in the previous ledger. Unless
                         ' that row has env_kbn "1", the sync still runs and the current row is
-                        ' read again at 469.
+                        ' read again after it.
                         OnlyRow = Entity.T070MemberDic.GetCurrentComMemberInfoPrev()
 
                         If Not OnlyRow Is Nothing Then
@@ -280,7 +280,7 @@ Public Class Frm420107K01P01V01
                     End If
 
                 Else
-                    ' The error text is shown, and the flow still reaches the common tail at 665.
+                    ' The error text is shown, and the flow still reaches the common tail.
                     MessageBox.Show(args(9), "エラー", MessageBoxButtons.OK)
                 End If
 
@@ -913,7 +913,7 @@ Public Class Frm420107K01P01V01
             da.BeginTransaction()
             argWaitingForm.SetMessage("クライアントモジュールダウンロード処理中．．．")
             ' A non-null DownloadDt means a new client module arrived. The download is committed,
-            ' the updater is refreshed, and the process exits at 1133.
+            ' the updater is refreshed, and the process exits.
             errMsg = CenterServiceAction.ClientSetupDownload(da, DownloadDt)
             If Not errMsg = String.Empty OrElse isCancel Then
                 If Not errMsg = String.Empty Then
@@ -1079,7 +1079,7 @@ Public Class Frm420107K01P01V01
                 For i = 0 To rtnMasterSaves.Length - 1
                     rtnMasterSaves(i).AcceptChanges()
                     ' Empty slots become Nothing, and MasterDownload and TableUpdate then receive
-                    ' Nothing for them. Any Nothing slot also sets T030MasterUpFlg at 1322. When
+                    ' Nothing for them. Any Nothing slot also sets T030MasterUpFlg below. When
                     ' MemberCheckDt is Nothing, every slot stays Nothing.
                     If rtnMasterSaves(i).Rows.Count = 0 Then
                         rtnMasterSaves(i) = Nothing
