@@ -62,9 +62,7 @@ Public Class Svc420107K01P01V01
     ''' <returns>LockStatus</returns>
     ''' <remarks></remarks>
     Public Function CheckLockFile(ByRef LockPC As String) As Entity.T070XclCtl.LockStatus
-        Dim obj420107K01P01V01_LockStatus As Entity.T070XclCtl.LockStatus
-        obj420107K01P01V01_LockStatus = T070XclCtl_Service.CheckLockFile(LockPC)
-        Return obj420107K01P01V01_LockStatus
+        Return T070XclCtl_Service.CheckLockFile(LockPC)
     End Function
 
     ''' <summary>

@@ -511,7 +511,6 @@ Public Class Frm420107K01P01V01
     ''' startup_backup_kbn is "1".
     ''' </summary>
     Private Sub BackUPStartup()
-        Dim hashTable As New Hashtable
         If hojidate > 0 And Directory.Exists(backupPath) Then
             Dim currDate As Date = Now.Date()
             Dim targetFolder As New IO.DirectoryInfo(backupPath)
@@ -548,8 +547,7 @@ Public Class Frm420107K01P01V01
             hashTable.Add("backup_path", backupPath)
             Biz.BizCommon.BackUpDatabase(hashTable, "START")
         ElseIf switch.Equals("shrjis") Then
-            Dim lret As Long
-            lret = Set_shrjis()
+            Set_shrjis()
         End If
         Return True
     End Function
@@ -1439,7 +1437,6 @@ Public Class Frm420107K01P01V01
         Dim lpOutputData1 As String
         Dim lpOutputData2 As String
         Dim lpOutputData3 As String
-        Dim Dummy As String
 
         ' VB strings have no escapes, so "\\" appends two backslash characters.
         lpInputDataFolder = My.Application.Info.DirectoryPath & "\\"
@@ -1456,7 +1453,6 @@ Public Class Frm420107K01P01V01
         lpOutputData1 = String.Empty
         lpOutputData2 = String.Empty
         lpOutputData3 = String.Empty
-        Dummy = String.Empty
 
         If SystemContext.SysInfo.SQLType = SqlType.SQL_SERVER Then
             Dim file As String = "ZIPAREA.csv"
@@ -1500,7 +1496,6 @@ Public Class Frm420107K01P01V01
     End Function
 
     Private Sub Set_shrjis_End()
-        Dim lret As Long
         '文字列編集
         Dim lpInputDataFolder As String
         Dim lpFunction As String
@@ -1515,7 +1510,6 @@ Public Class Frm420107K01P01V01
         Dim lpOutputData1 As String
         Dim lpOutputData2 As String
         Dim lpOutputData3 As String
-        Dim Dummy As String
 
         lpInputDataFolder = My.Application.Info.DirectoryPath & "\\"
         lpFunction = String.Empty
@@ -1531,13 +1525,12 @@ Public Class Frm420107K01P01V01
         lpOutputData1 = String.Empty
         lpOutputData2 = String.Empty
         lpOutputData3 = String.Empty
-        Dummy = String.Empty
 
         lpFunction = "ZIP"
         lpShuryo = "END"
         lpGyoSu = "0"
 
-        lret = SHRJIS_DLL.SUB_SHRJIS.SUB_SHRJIS_SHR(lpInputDataFolder, lpFunction, lpShuryo, lpFromToDir, lpGyoSu, lpInputData1, lpInputData2, lpInputData3, lpInputData4, lpInputData5, lpOutputData1, lpOutputData2, lpOutputData3)
+        SHRJIS_DLL.SUB_SHRJIS.SUB_SHRJIS_SHR(lpInputDataFolder, lpFunction, lpShuryo, lpFromToDir, lpGyoSu, lpInputData1, lpInputData2, lpInputData3, lpInputData4, lpInputData5, lpOutputData1, lpOutputData2, lpOutputData3)
 
     End Sub
 
@@ -1577,87 +1570,66 @@ Public Class Frm420107K01P01V01
             fileNameFormat = "IF_ERROR_01_"
             Dim fi As IO.FileInfo
             Dim procErrDate As String
-            Dim res5minStr As String
-            Dim err5minInfo As String
             For Each fi In dir.GetFiles(fileNameFormat & "*.dat")
                 procErrDate = fi.Name.Split(".")(0).Replace(fileNameFormat, String.Empty)
                 If procErrDate <= targetStr Then
-                    res5minStr = String.Empty
-                    res5minStr = MessageManger.GetMessage("E0742019074")
-
-                    MessageBox.Show(res5minStr, "エラー", MessageBoxButtons.OK, MessageBoxIcon.Error)
+                    MessageBox.Show(MessageManger.GetMessage("E0742019074"), "エラー", MessageBoxButtons.OK, MessageBoxIcon.Error)
                     Me.Close() 'アプリケーション終了
                     Exit Sub
                 End If
 
-                err5minInfo = String.Empty
-                err5minInfo = MessageManger.GetMessage("E0742019075")
-
-                MessageBox.Show(err5minInfo, "エラー", MessageBoxButtons.OK, MessageBoxIcon.Error)
+                MessageBox.Show(MessageManger.GetMessage("E0742019075"), "エラー", MessageBoxButtons.OK, MessageBoxIcon.Error)
                 Exit Sub
             Next
 
             fileNameFormat = "IF_TIMEOUT_"
             Dim checkDate As String
-            Dim resCntStr As String
+            Dim firstLine As String
             Dim fis As IO.FileInfo
             For Each fis In dir.GetFiles(fileNameFormat & "*.dat")
                 Dim sr As New IO.StreamReader(fis.FullName)
-                resCntStr = sr.ReadLine()
+                firstLine = sr.ReadLine()
                 sr.Close()
                 sr.Dispose()
                 ' A timeout file whose first line is not "TIMEOUT" stops this loop and moves on to
                 ' IF_ERROR_03. An empty file counts as "TIMEOUT".
-                If resCntStr IsNot Nothing AndAlso Not resCntStr.Trim().ToUpper() = "TIMEOUT" Then
+                If firstLine IsNot Nothing AndAlso Not firstLine.Trim().ToUpper() = "TIMEOUT" Then
                     Exit For
                 End If
                 checkDate = fis.Name.Split(".")(0).Replace(fileNameFormat, String.Empty)
 
                 If checkDate <= targetStr Then
-                    resCntStr = String.Empty
-                    resCntStr = MessageManger.GetMessage("E0742019072")
-
-                    MessageBox.Show(resCntStr, "エラー", MessageBoxButtons.OK, MessageBoxIcon.Error)
+                    MessageBox.Show(MessageManger.GetMessage("E0742019072"), "エラー", MessageBoxButtons.OK, MessageBoxIcon.Error)
                     Me.Close() 'アプリケーション終了
                     Exit Sub
                 End If
 
-                Dim showMessage As String = String.Empty
-                showMessage = MessageManger.GetMessage("E0742019073")
-
-                MessageBox.Show(showMessage, "エラー", MessageBoxButtons.OK, MessageBoxIcon.Error)
+                MessageBox.Show(MessageManger.GetMessage("E0742019073"), "エラー", MessageBoxButtons.OK, MessageBoxIcon.Error)
                 Exit Sub
             Next
 
             fileNameFormat = "IF_ERROR_03_"
             Dim procErrDate2 As String
-            Dim resCnt As String
             Dim fis2 As IO.FileInfo
             For Each fis2 In dir.GetFiles(fileNameFormat & "*.dat")
                 Dim sr2 As New IO.StreamReader(fis2.FullName)
-                resCnt = sr2.ReadLine()
+                firstLine = sr2.ReadLine()
                 sr2.Close()
                 sr2.Dispose()
                 'ファイル内容が定型の場合は、中断
-                If resCnt IsNot Nothing AndAlso resCnt.Trim().ToUpper() = "TIMEOUT" Then
+                If firstLine IsNot Nothing AndAlso firstLine.Trim().ToUpper() = "TIMEOUT" Then
                     Exit For
                 End If
 
                 procErrDate2 = fis2.Name.Split(".")(0).Replace(fileNameFormat, String.Empty)
                 If procErrDate2 <= targetStr Then
                     'ダイアログ表示
-                    Dim resCnt2 As String = String.Empty
-                    resCnt2 = MessageManger.GetMessage("E0742019074")
-
-                    MessageBox.Show(resCnt2, "エラー", MessageBoxButtons.OK, MessageBoxIcon.Error)
+                    MessageBox.Show(MessageManger.GetMessage("E0742019074"), "エラー", MessageBoxButtons.OK, MessageBoxIcon.Error)
                     Me.Close() 'アプリケーション終了
                     Exit For
                 End If
 
-                Dim infocnt As String = String.Empty
-                infocnt = MessageManger.GetMessage("E0742019075")
-
-                MessageBox.Show(infocnt, "エラー", MessageBoxButtons.OK, MessageBoxIcon.Error)
+                MessageBox.Show(MessageManger.GetMessage("E0742019075"), "エラー", MessageBoxButtons.OK, MessageBoxIcon.Error)
                 Exit For
             Next
         End If

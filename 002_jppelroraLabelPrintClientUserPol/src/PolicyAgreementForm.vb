@@ -118,9 +118,6 @@ Public Class PolicyAgreementForm
             Dim sourceFilePath As String = ""
             Dim destFilePath As String = ""
 
-            Dim destDirPath As String = ""
-            sourceFilePath = ""
-
             Dim path As String = "userpolicy.pdf"
 
             Me.SaveFileDialog.InitialDirectory = _
@@ -136,10 +133,9 @@ Public Class PolicyAgreementForm
                 Windows.Forms.DialogResult.OK Then
 
                 '現在選択しているファイルのパスを取得する
-                destDirPath = Me.SaveFileDialog.FileName
+                destFilePath = Me.SaveFileDialog.FileName
 
                 sourceFilePath = Application.StartupPath + "\userpolicy\pdf\userpolicy.pdf"
-                destFilePath = destDirPath
 
                 ' An existing file is overwritten, and a missing source PDF throws and is only
                 ' logged.
