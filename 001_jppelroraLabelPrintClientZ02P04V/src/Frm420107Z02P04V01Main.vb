@@ -651,8 +651,8 @@ Public Class Frm420107Z02P04V01Main
 
             'ローカルテーブルにリンクを作成 '
             For Each fi As System.IO.FileInfo In upMaster.GetFiles("_*.csv")
-                Dim linkName As String = fi.Name.Replace("_", String.Empty).Replace(".csv", String.Empty).ToString & "A"
-                Dim sourceName As String = fi.Name.ToString
+                Dim linkName As String = fi.Name.Replace("_", String.Empty).Replace(".csv", String.Empty) & "A"
+                Dim sourceName As String = fi.Name
                 Z01I01V01.Utility.WriteTraceLog.WriteTraceLog("既存リンクの確認:linkName" & " = " & linkName, "Start")
                 If TableExists(nDb, linkName) Then
                     Dim curTd As Microsoft.Office.Interop.Access.Dao.TableDef = nDb.TableDefs(linkName)

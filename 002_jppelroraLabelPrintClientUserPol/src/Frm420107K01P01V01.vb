@@ -566,8 +566,8 @@ Public Class Frm420107K01P01V01
             Return False
         End If
 
-        Dim PrgDownVer As String = Utility.Core.ReplaceNullValueAsString(CustRow("download_ver").ToString(), String.Empty)
-        Dim PrgVer As String = Utility.Core.ReplaceNullValueAsString(CustRow("update_ver").ToString(), String.Empty)
+        Dim PrgDownVer As String = Utility.Core.ReplaceNullValueAsString(CustRow("download_ver"), String.Empty)
+        Dim PrgVer As String = Utility.Core.ReplaceNullValueAsString(CustRow("update_ver"), String.Empty)
 
         Dim dir As New System.IO.DirectoryInfo(IO.Path.Combine(My.Application.Info.DirectoryPath, "verapp"))
         Dim IsVerFolder As Boolean = False
@@ -691,8 +691,8 @@ Public Class Frm420107K01P01V01
         ' FormClosing. The next form is modal, and this handler ends when that form returns.
         Me.Hide()
         Dim CustRow As DataRow = Entity.T070VerInf.FindByPrimaryKey(SystemContext.ComMemberID, SystemContext.ComPcID, "AC", "利用規約同意年月日")
-        Dim PrgVer As String = Utility.Core.ReplaceNullValueAsString(CustRow?("update_ver")?.ToString(), String.Empty)
-        Dim PrgDownVer As String = Utility.Core.ReplaceNullValueAsString(CustRow?("download_ver")?.ToString(), String.Empty)
+        Dim PrgVer As String = Utility.Core.ReplaceNullValueAsString(CustRow?("update_ver"), String.Empty)
+        Dim PrgDownVer As String = Utility.Core.ReplaceNullValueAsString(CustRow?("download_ver"), String.Empty)
         ' download_ver and update_ver are compared as text, so they compare like numbers only when
         ' they have the same length. For example, "9" > "10" is True.
         If PrgDownVer > PrgVer Then
@@ -932,8 +932,8 @@ Public Class Frm420107K01P01V01
                     ' Here PrgVer holds download_ver and PrgDownVer holds update_ver, the reverse
                     ' of CheckPrgVersion. The arguments still line up: field 7 is download_ver in
                     ' both places, and field 8 is update_ver, or ClientVersion on SQL Server.
-                    Dim PrgVer As String = Utility.Core.ReplaceNullValueAsString(dr("download_ver").ToString(), String.Empty)
-                    Dim PrgDownVer As String = Utility.Core.ReplaceNullValueAsString(dr("update_ver").ToString(), String.Empty)
+                    Dim PrgVer As String = Utility.Core.ReplaceNullValueAsString(dr("download_ver"), String.Empty)
+                    Dim PrgDownVer As String = Utility.Core.ReplaceNullValueAsString(dr("update_ver"), String.Empty)
 
                     If SystemContext.SysInfo.SQLType = SqlType.SQL_SERVER Then
                         If service.CopyTozDrv() = False Then
@@ -1234,9 +1234,9 @@ Public Class Frm420107K01P01V01
                 If MasterSave IsNot Nothing AndAlso MasterSave.Rows.Count > 0 Then
                     '-----------------
                     ' リンクテーブルの作成
-                    Utility.WriteTraceLog.WriteTraceLog("upMaster_org⇒upMasterコピー処理" & MasterSave.TableName.ToString(), "Start")
+                    Utility.WriteTraceLog.WriteTraceLog("upMaster_org⇒upMasterコピー処理" & MasterSave.TableName, "Start")
                     If CopyCsv(MasterSave, 0) = True Then
-                        Utility.WriteTraceLog.WriteTraceLog("upMaster_org⇒upMasterコピー成功" & MasterSave.TableName.ToString(), "End")
+                        Utility.WriteTraceLog.WriteTraceLog("upMaster_org⇒upMasterコピー成功" & MasterSave.TableName, "End")
                     End If
                     argWaitingForm.SetMessage("リンクテーブル処理中．．．")
 
@@ -1670,9 +1670,9 @@ Public Class Frm420107K01P01V01
             For Each fi As System.IO.FileInfo In dir.GetFiles("_*.csv")
 
 
-                linkName = fi.Name.Replace("_", "").Replace(".csv", "").ToString() & "A"
+                linkName = fi.Name.Replace("_", "").Replace(".csv", "") & "A"
 
-                Dim sourceTableName As String = fi.Name.ToString()
+                Dim sourceTableName As String = fi.Name
 
                 Utility.WriteTraceLog.WriteTraceLog("既存リンクの確認:linkName = " & linkName, "Start")
 

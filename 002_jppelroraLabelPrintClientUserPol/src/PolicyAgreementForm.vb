@@ -84,7 +84,7 @@ Public Class PolicyAgreementForm
             Dim hyoujiCtrlArray = New String() {"AC"}
 
             If row IsNot Nothing Then
-                updateDate = Core.ReplaceNullValueAsString(row("download_ver").ToString, String.Empty)
+                updateDate = Core.ReplaceNullValueAsString(row("download_ver"), String.Empty)
             End If
 
             'データアクセス
