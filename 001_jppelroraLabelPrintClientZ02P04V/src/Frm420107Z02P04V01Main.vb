@@ -18,7 +18,7 @@ Public Class Frm420107Z02P04V01Main
     Private Const ELLAPSED_TIME As Integer = 3000
     Private Const LOOP_COUNT As Integer = 30
 
-    Private LineMode As Integer = 0 '0:オンライン 1:オフライン
+    Private LineMode As Integer = c_MODE_ONLINE '0:オンライン 1:オフライン
     Private isCancel As Boolean = False
     Private ErrMessage As String = String.Empty
     Private _ReturnCD As String = RETURN_VALUE_OK

@@ -21,7 +21,7 @@ Public Class MasterImportSubForm
     ''' <param name="sender"></param> 
     ''' <param name="e"></param> 
     ''' <remarks></remarks>
-    Private Sub FrmNinshoSub_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Me.Load
+    Private Sub MasterImportSubForm_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Me.Load
         'ドライブの選択候補をクリア
         Me.cmbUSB.Items.Clear()
 

@@ -186,12 +186,12 @@ Public Class Svc420107K01P01V01
             Dim diFrom As New System.IO.DirectoryInfo(LocalFolder)
             'フォルダごとzipにしてZドライブにコピー(Vドライブにすでにある場合は削除後コピー）
             For Each fol As System.IO.DirectoryInfo In diFrom.GetDirectories("*")
-                Dim zipname As New C1.C1Zip.C1ZipFile()
-                zipname.Create(fol.FullName & ".zip")
+                Dim zipFile As New C1.C1Zip.C1ZipFile()
+                zipFile.Create(fol.FullName & ".zip")
                 Try
-                    zipname.Entries.AddFolder(fol.FullName, "*.*", True)
+                    zipFile.Entries.AddFolder(fol.FullName, "*.*", True)
                 Finally
-                    zipname.Close()
+                    zipFile.Close()
                 End Try
                 If System.IO.File.Exists(System.IO.Path.Combine(zDrvFolder, fol.Name & ".zip")) Then
                     If Not Utility.Core.DeleteFile(System.IO.Path.Combine(zDrvFolder, fol.Name & ".zip")) Then

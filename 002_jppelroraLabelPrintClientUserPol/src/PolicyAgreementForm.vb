@@ -69,7 +69,7 @@ Public Class PolicyAgreementForm
 
     End Sub
 
-    Private Sub btnLogin_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnStartMenu.Click
+    Private Sub btnStartMenu_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnStartMenu.Click
 
         Try
             ' The screen is hidden rather than closed, because closing it would end the process.
@@ -112,7 +112,7 @@ Public Class PolicyAgreementForm
 
     End Sub
 
-    Private Sub btnPrint_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnPrintPdf.Click
+    Private Sub btnPrintPdf_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnPrintPdf.Click
 
         Try
             Dim sourceFilePath As String = ""
@@ -147,7 +147,7 @@ Public Class PolicyAgreementForm
 
     End Sub
 
-    Private Sub FunctionButton1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnClose.Click, btnClose.Click
+    Private Sub btnClose_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnClose.Click
 
         Me.Close()
         'プロセスを終了する
@@ -155,7 +155,7 @@ Public Class PolicyAgreementForm
 
     End Sub
 
-    Private Sub chkPRINT_NO_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles chkRiyoKiyakuDoui.CheckedChanged
+    Private Sub chkRiyoKiyakuDoui_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles chkRiyoKiyakuDoui.CheckedChanged
         Try
             '規約に同意に☑をした
             If chkRiyoKiyakuDoui.Checked = True Then
