@@ -200,8 +200,8 @@ Public Class Frm420107K01P01V01
 
                             service.DeleteLockFile()
 
-                            Dim WaitingForm_connectCenterInterface As New WaitingForm(Me, "shrjis")
-                            WaitingForm_connectCenterInterface.ShowDialog()
+                            Dim WaitingForm_setShrjis As New WaitingForm(Me, "shrjis")
+                            WaitingForm_setShrjis.ShowDialog()
 
                             ' shr_jis修正 2014/08/30
                             Set_shrjis_End()
@@ -226,8 +226,8 @@ Public Class Frm420107K01P01V01
                                 End If
                                 service.DeleteLockFile()
 
-                                Dim WaitingForm_connectCenterInterface As New WaitingForm(Me, "shrjis")
-                                WaitingForm_connectCenterInterface.ShowDialog()
+                                Dim WaitingForm_setShrjis As New WaitingForm(Me, "shrjis")
+                                WaitingForm_setShrjis.ShowDialog()
 
                                 ' shr_jis修正 2014/08/30
                                 Set_shrjis_End()
@@ -247,9 +247,9 @@ Public Class Frm420107K01P01V01
                     ' On SQL Server, a lock held by another client blocks the sync. This branch
                     ' checks the lock but does not create one.
                     If SystemContext.SysInfo.SQLType = SqlType.SQL_SERVER Then
-                        Dim EndYesNo As String = String.Empty
-                        If service.CheckLockFile(EndYesNo) = Z01I01V01.Entity.T070XclCtl.LockStatus.Other Then
-                            MessageBox.Show(MessageManger.GetMessage("E0742019056", EndYesNo), "エラー", MessageBoxButtons.OK, MessageBoxIcon.Error)
+                        Dim LockPC As String = String.Empty
+                        If service.CheckLockFile(LockPC) = Z01I01V01.Entity.T070XclCtl.LockStatus.Other Then
+                            MessageBox.Show(MessageManger.GetMessage("E0742019056", LockPC), "エラー", MessageBoxButtons.OK, MessageBoxIcon.Error)
                             Me.Close()
 
                             Exit Sub
@@ -312,9 +312,9 @@ Public Class Frm420107K01P01V01
                         Next
                     End If
                     If service.VersionComp(PrgVer, SystemContext.SysInfo.ClientVersion) = Svc420107K01P01V01.VerCmpStatus.VerUpper Then
-                        Dim EndYesNo As String = String.Empty
-                        If service.CheckLockFile(EndYesNo) = Z01I01V01.Entity.T070XclCtl.LockStatus.Other Then
-                            MessageBox.Show(MessageManger.GetMessage("E0742019056", EndYesNo), "エラー", MessageBoxButtons.OK, MessageBoxIcon.Error)
+                        Dim LockPC As String = String.Empty
+                        If service.CheckLockFile(LockPC) = Z01I01V01.Entity.T070XclCtl.LockStatus.Other Then
+                            MessageBox.Show(MessageManger.GetMessage("E0742019056", LockPC), "エラー", MessageBoxButtons.OK, MessageBoxIcon.Error)
                             Me.Close()
 
                             Exit Sub
@@ -398,8 +398,8 @@ Public Class Frm420107K01P01V01
 
                         service.DeleteLockFile()
 
-                        Dim WaitingForm_connectCenterInterface As New WaitingForm(Me, "shrjis")
-                        WaitingForm_connectCenterInterface.ShowDialog()
+                        Dim WaitingForm_setShrjis As New WaitingForm(Me, "shrjis")
+                        WaitingForm_setShrjis.ShowDialog()
 
                         ' shr_jis修正 2014/08/30
                         Set_shrjis_End()
@@ -421,8 +421,8 @@ Public Class Frm420107K01P01V01
                             End If
                             service.DeleteLockFile()
 
-                            Dim WaitingForm_connectCenterInterface As New WaitingForm(Me, "shrjis")
-                            WaitingForm_connectCenterInterface.ShowDialog()
+                            Dim WaitingForm_setShrjis As New WaitingForm(Me, "shrjis")
+                            WaitingForm_setShrjis.ShowDialog()
 
                             ' shr_jis修正 2014/08/30
                             Set_shrjis_End()
@@ -442,10 +442,10 @@ Public Class Frm420107K01P01V01
                 ' The lock is created only on Success. Other statuses, apart from Other, carry on
                 ' without a lock.
                 If SystemContext.SysInfo.SQLType = SqlType.SQL_SERVER Then
-                    Dim EndYesNo As String = String.Empty
-                    Dim lckRet As Z01I01V01.Entity.T070XclCtl.LockStatus = service.CheckLockFile(EndYesNo)
+                    Dim LockPC As String = String.Empty
+                    Dim lckRet As Z01I01V01.Entity.T070XclCtl.LockStatus = service.CheckLockFile(LockPC)
                     If lckRet = Z01I01V01.Entity.T070XclCtl.LockStatus.Other Then
-                        MessageBox.Show(MessageManger.GetMessage("E0742019056", EndYesNo), "エラー", MessageBoxButtons.OK, MessageBoxIcon.Error)
+                        MessageBox.Show(MessageManger.GetMessage("E0742019056", LockPC), "エラー", MessageBoxButtons.OK, MessageBoxIcon.Error)
                         Me.Close()
                         Exit Sub
                     ElseIf lckRet = Z01I01V01.Entity.T070XclCtl.LockStatus.Success Then
@@ -580,10 +580,10 @@ Public Class Frm420107K01P01V01
             ' On SQL Server, a lock held by another client stops this. The newest version is
             ' pushed to the server before the local copy is made.
             If SystemContext.SysInfo.SQLType = SqlType.SQL_SERVER Then
-                Dim EndYesNo As String = String.Empty
-                Dim lckRet As Z01I01V01.Entity.T070XclCtl.LockStatus = service.CheckLockFile(EndYesNo)
+                Dim LockPC As String = String.Empty
+                Dim lckRet As Z01I01V01.Entity.T070XclCtl.LockStatus = service.CheckLockFile(LockPC)
                 If lckRet = Z01I01V01.Entity.T070XclCtl.LockStatus.Other Then
-                    MessageBox.Show(MessageManger.GetMessage("E0742019056", EndYesNo), "エラー", MessageBoxButtons.OK, MessageBoxIcon.Error)
+                    MessageBox.Show(MessageManger.GetMessage("E0742019056", LockPC), "エラー", MessageBoxButtons.OK, MessageBoxIcon.Error)
                     Me.Close()
                     Return False
                 ElseIf lckRet = Z01I01V01.Entity.T070XclCtl.LockStatus.Success Then
